@@ -1,0 +1,350 @@
+Imports System.ComponentModel
+Imports System.Web.UI
+Imports GalvaVik.Layout
+Imports GalvaVik.Field
+Imports GalvaVik.Designer
+Imports Parser = ASPXParser
+Imports GalvaVik.SyntaxEditor
+Imports GalvaVik.Designer.AttributeEditor
+
+Partial Public Class Grid
+    Inherits DataGridView
+    Implements GalvaVik.CSharpUtilities.MenuManagers.ISupportsEdit
+
+#Region "Data members"
+    Private _selectStartInfo As HitTestInfo = Nothing
+    Private _autoScrollPoint As Point = Nothing
+    Private _autoScrollCounter As Integer
+    Private _rightMouseDownInfo As HitTestInfo = Nothing
+    Private _rightMouseDownTag As Parser.Tag = Nothing
+    Private _rightMouseDownPoint As Point = Nothing
+    Private _draggedGenTagName As String
+    Private _layoutMgr As BaseLayout
+    Private _panelName As String
+    Private _graphics As Graphics
+    Private _scrollPosition As Integer
+    Private _tableAttributes() As AttributeType
+
+    Private components As IContainer
+    Private _draggingCellOffset As New Point()
+    Private _dragDropColInfo As DragDropColumnInfo
+    Private _dragDropRowInfo As DragDropRowInfo
+    Private _dragDropCellInfo As DragDropCellInfo
+    Private _movingTag As Boolean = False
+    Private _stopResetCurrentCell As Boolean = False
+    Private _updateQuickEditorFunc As UpdateQuickEditorDelegate
+    Private _htmlAttributeDlg As HTMLAttributeDialog
+
+    Private _rows As ArrayList
+
+    Private Declare Function GetKeyState Lib "user32" (ByVal nVirtKey As Long) As Integer
+
+    Private cellMenu As CellMenu
+    Private sectionHeaderMenu As SectionHeaderMenu
+    Private columnHeaderMenu As ColumnHeaderMenu
+    Private rowHeaderMenu As RowHeaderMenu
+#End Region
+
+    Private Sub InitializeComponent()
+        CType(Me, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+
+        Me.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.None
+        Me.AutoSizeRowsMode = System.Windows.Forms.DataGridViewAutoSizeRowsMode.None
+
+        Me.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.DisableResizing
+
+        Me.BackgroundColor = System.Drawing.Color.White
+        Me.EnableHeadersVisualStyles = False
+        CType(Me, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+
+    Public Sub New()
+        InitializeComponent()
+        _graphics = CreateGraphics()
+    End Sub
+
+    Public Sub Initialize(ByVal layoutMgr As BaseLayout, ByVal position As Position)
+        _layoutMgr = layoutMgr
+        _currentTagtId = ""
+
+        cellMenu = New CellMenu(Me)
+        sectionHeaderMenu = New SectionHeaderMenu(Me)
+        columnHeaderMenu = New ColumnHeaderMenu(Me)
+        rowHeaderMenu = New RowHeaderMenu(Me)
+
+        ' A stored layout is used only if its first row holds at least one cell. Otherwise the
+        ' layout manager's prototype is loaded and the first cell is auto-selected.
+        If Not layoutMgr.DataLayout Is Nothing AndAlso layoutMgr.DataLayout.Row IsNot Nothing AndAlso layoutMgr.DataLayout.Row.Length > 0 AndAlso layoutMgr.DataLayout.Row(0).Cell.Length > 0 Then
+            LoadLayout(layoutMgr.DataLayout, False)
+            _tableAttributes = AttributeType.Clone(layoutMgr.DataLayout.TableAttributes)
+        Else
+            LoadLayout(layoutMgr.GetPrototype, True)
+            _tableAttributes = CType(New ArrayList().ToArray(GetType(AttributeType)), AttributeType())
+        End If
+
+        If Not position Is Nothing AndAlso position.UpperRow <> -1 AndAlso position.LeftColumn <> -1 Then
+            ' The grid grows to at least SelectedRow + 1 rows and SelectedColumn + 1 columns,
+            ' so a saved selection at row 30 needs 31 rows. A selection of -1 asks for no
+            ' growth.
+            EnsureMinSize(position.SelectedRow + 1, position.SelectedColumn + 1)
+
+            Dim selectedCell As GridCell
+            Dim upperLeftCell As GridCell = GetCell(position.UpperRow, position.LeftColumn)
+            FirstDisplayedCell = upperLeftCell
+            selectedCell = GetCell(position.SelectedRow, position.SelectedColumn)
+            If position.SelectedRow = -1 OrElse position.SelectedColumn = -1 Then
+                selectedCell = upperLeftCell
+            End If
+
+            ' A section header is not a selectable field cell, so the selection moves to the
+            ' cell directly below it.
+            If selectedCell.IsSectionHeader Then
+                selectedCell = GetCell(selectedCell.RowIndex + 1, selectedCell.ColumnIndex)
+            End If
+
+            SetSpannedCellSelected(selectedCell.ColumnIndex, selectedCell.RowIndex, selectedCell.CellSpan, selectedCell.RowSpan)
+            CurrentCell = selectedCell
+        Else
+            FirstDisplayedScrollingColumnIndex = layoutMgr.GetDefaultSelectedColumnIndex
+            Dim defaultCell As GridCell = GetCell(GetFirstCellInSection(0).RowIndex, FirstDisplayedScrollingColumnIndex)
+            SetSpannedCellSelected(defaultCell.ColumnIndex, defaultCell.RowIndex, defaultCell.CellSpan, defaultCell.RowSpan)
+            CurrentCell = defaultCell
+        End If
+        ' The drag start point is set to the current cell's top-left corner, so a drag that
+        ' begins without a new mouse-down starts from this cell.
+        _selectStartInfo = HitTest(GetCellDisplayRectangle(CurrentCell.ColumnIndex, CurrentCell.RowIndex, True).X, _
+                          GetCellDisplayRectangle(CurrentCell.ColumnIndex, CurrentCell.RowIndex, True).Y)
+        RaiseCurrentTagChangedIfNecessary(True)
+    End Sub
+
+    Private Shadows Sub LoadLayout(ByVal layout As DataLayout, Optional ByVal autoSelectFirstCell As Boolean = True)
+
+        SuspendLayout()
+        CurrentCell = Nothing
+        Columns.Clear()
+        ' Scroll bars stay hidden while rows and columns are rebuilt and are restored once the
+        ' minimum size has been reached.
+        ScrollBars = ScrollBars.None
+        ' Rows are inserted while virtual mode is on. It is switched off again before the
+        ' cells are filled from the layout.
+        VirtualMode = True
+        _selectStartInfo = Nothing ' Otherwise the  CurrentCellChanged event will be fired after the HitTestInfo is set
+        _rightMouseDownInfo = Nothing
+        _rightMouseDownTag = Nothing
+        _rightMouseDownPoint = Nothing
+        _draggedGenTagName = Nothing
+        _currentTagtId = ""
+
+        Dim rowidx As Integer = 1
+        InitializeCols(layout)
+
+        Dim headerText As String
+        For Each section As RowSectionType In _layoutMgr.RowSections
+            headerText = _layoutMgr.GetSectionHeaderText(section)
+            If headerText <> "" Then
+                InsertSectionHeader(headerText)
+            End If
+            If layout.GetRowsByType(section).Length > 0 Then
+                InitializeRows(layout, section, rowidx)
+            Else
+                ' A section with no rows in the layout still gets one empty row, so every
+                ' section can be dropped into.
+                InsertRowBelow(RowCount, 1)
+            End If
+        Next
+
+        VirtualMode = False
+        For Each section As RowSectionType In _layoutMgr.RowSections
+            InitializeGridCells(layout, section, rowidx)
+        Next
+
+        ' Columns are ensured first, so the first-cell selection below always has at least 20
+        ' columns. Rows are padded to 20 only afterwards.
+        EnsureMinSize(0, 20)
+        Focus()
+
+        If autoSelectFirstCell Then
+            CurrentCell = Nothing
+            If RowCount > 0 AndAlso ColumnCount > 0 Then
+                CurrentCell = GetFirstCellInSection(0)
+                SetSpannedCellSelected(CurrentCell.ColumnIndex, CurrentCell.RowIndex, 1, 1)
+                _selectStartInfo = HitTest(GetCellDisplayRectangle(CurrentCell.ColumnIndex, CurrentCell.RowIndex, True).X, _
+                GetCellDisplayRectangle(CurrentCell.ColumnIndex, CurrentCell.RowIndex, True).Y)
+            End If
+        End If
+
+        ' The row header is as wide as four "Z" characters in its font plus 14 pixels. If the
+        ' text measures 40 pixels, the header is 54 pixels wide.
+        RowHeadersWidth = Convert.ToInt32(_graphics.MeasureString("ZZZZ", RowHeaderCell.Font).Width) + 14
+
+        EnsureMinSize(20, 0)
+        ScrollBars = ScrollBars.Both
+
+        RaiseCurrentTagChangedIfNecessary(True)
+
+        ResumeLayout(False)
+
+        Focus()
+    End Sub
+
+    Public Sub EnsureMinSize(ByVal rowSize As Integer, ByVal colSize As Integer)
+        ' Make sure the layout meets the min. size requirement
+        If ColumnCount < colSize Then
+            InsertColRight(ColumnCount, colSize - ColumnCount)
+        End If
+        If RowCount < rowSize Then
+            InsertRowBelow(RowCount, rowSize - RowCount)
+        End If
+    End Sub
+
+    Public Sub EnsureMinSize(ByVal section As RowSectionType, ByVal rowSize As Integer, ByVal colSize As Integer)
+        ' Make sure the layout meets the min. size requirement
+        If ColumnCount < colSize Then
+            InsertColRight(ColumnCount, colSize - ColumnCount)
+        End If
+        Dim sectionRows As ArrayList = GetRowsInSection(section)
+        If sectionRows.Count < rowSize Then
+            Dim newRowsCount As Integer = rowSize - sectionRows.Count
+            ' An empty section gets its new rows directly under its header row. Otherwise they
+            ' go after the section's last row.
+            If sectionRows.Count = 0 Then
+                Dim row As GridRow = GetSectionHeaderRow(section)
+                InsertRowBelow(row.Index + 1, newRowsCount)
+            Else
+                Dim row As GridRow = CType(sectionRows(sectionRows.Count - 1), GridRow)
+                InsertRowBelow(row.Index + 1, newRowsCount)
+            End If
+        End If
+    End Sub
+
+#Region "Events"
+
+    ' To tell the datagrid inform the DF that a certain tag needs to be moved
+    Public Event RemoveFromGrid As RemoveFromGridEventHandler ' the Boolean property of e is not used
+    Public Event NewControlDropping As NewControlDroppingEventHandler ' to check whether a specific control can be added e.Cancel = True means "NO"
+    Public Event ExistingControlDragAndMoved As ExistingControlDragAndMovedEventHandler ' to check whether a specific control can be dragged and moved
+    Public Event LayoutChanged As LayoutChangedEventHandler
+    Public Event SendCommand As SendCommandEventHandler
+
+    ' Raised when the current tag has changed since last time 
+    Public Event CurrentTagChanged As CurrentTagChangedEventHandler
+    ' Raised every time the cell member data is changed. 
+    Public Event CellChanged As CellChangedEventHandler
+
+
+#End Region
+
+    Private _currentTagtId As String = ""
+
+    ''' <summary>
+    ''' Column widths and row heights are recalculated from the cell contents before the base
+    ''' class repaints.
+    ''' </summary>
+    Public Overrides Sub Refresh()
+        Dim column As GridColumn
+        Dim row As GridRow
+        For Each column In Columns
+            column.UpdateColumnWidth()
+        Next
+        For Each row In Rows
+            row.UpdateRowHeight()
+        Next
+        MyBase.Refresh()
+    End Sub
+
+    Protected Overrides Function SetCurrentCellAddressCore(ByVal columnIndex As Integer, ByVal rowIndex As Integer, ByVal setAnchorCellAddress As Boolean, ByVal validateCurrentCell As Boolean, ByVal throughMouseClick As Boolean) As Boolean
+        ' Focus is taken before the address changes. Because Focus clears the flag again
+        ' before returning, the check below only affects calls made from inside the base
+        ' Focus.
+        If Not Me.Focused Then
+            Focus()
+        End If
+        ' While Focus is running, the requested address is replaced with the current cell's
+        ' own address (or -1, -1 when there is none), so gaining focus never changes the
+        ' selection.
+        If _stopResetCurrentCell Then
+            If CurrentCell Is Nothing Then
+                columnIndex = -1
+                rowIndex = -1
+            Else
+                columnIndex = CurrentCell.ColumnIndex
+                rowIndex = CurrentCell.RowIndex
+            End If
+        End If
+        Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+    End Function
+
+    Public Shadows Sub Focus()
+        If Not Me.Focused Then
+            ' The flag is raised only around the base Focus call, so any current-cell change
+            ' that focusing triggers is pinned to the existing cell instead of moving the
+            ' selection.
+            _stopResetCurrentCell = True
+            MyBase.Focus()
+            _stopResetCurrentCell = False
+        End If
+    End Sub
+
+    Public Function VersionConflictPageRecreateContinue() As Boolean
+        Dim menuItem As New ToolStripMenuItem()
+    End Function
+
+    Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
+        MyBase.OnMouseMove(e)
+        Dim hitInfo As HitTestInfo = HitTest(e.X, e.Y)
+        If IsNothing(_selectStartInfo) Then
+            Return
+        End If
+        ' A left-button move with Shift up starts a drag. Shift is left to extend the
+        ' selection instead.
+        If (e.Button And MouseButtons.Left) = MouseButtons.Left AndAlso Not IsShiftKeyDown() Then
+            Dim hitCell As GridCell = GetCell(hitInfo)
+            ' A start point inside a cell drags the selected cells, but never a section
+            ' header. A start point on a row header or column header, where only one index is
+            ' non-negative, drags whole rows or columns.
+            If _selectStartInfo.ColumnIndex >= 0 AndAlso _selectStartInfo.RowIndex >= 0 Then
+                If CurrentCell IsNot Nothing Then
+                    If CType(CurrentCell, GridCell).IsSectionHeader Then
+                        Return
+                    End If
+                    Me.DoDragDrop(_selectStartInfo, DragDropEffects.Move)
+                End If
+            ElseIf _selectStartInfo.ColumnIndex >= 0 OrElse _selectStartInfo.RowIndex >= 0 Then
+                Me.DoDragDrop(_selectStartInfo, DragDropEffects.Move)
+            End If
+        End If
+    End Sub
+
+    Protected Overrides Sub OnDragEnter(ByVal drgevent As DragEventArgs)
+        DisplayDebugMessage("OnDragEnter is called")
+        MyBase.OnDragEnter(drgevent)
+        Dim selectedCells, selectedColumns, selectedRows As ArrayList
+        Dim selectedTag As Parser.Tag = GetSelectedTag()
+        selectedCells = GetSelectedCells()
+        selectedRows = GetSelectedRows()
+        selectedColumns = GetSelectedColumns()
+        ' Tree-node data is a new control dropped from outside, so no move info is built for
+        ' it. For a move, cells take priority over rows, and rows over columns.
+        If Not drgevent.Data.GetDataPresent("System.Windows.Forms.TreeNode") Then
+            If selectedCells.Count > 0 Then
+                Dim selectedColumnCount, selectedRowCount As Integer
+                Dim dragLayout As DataLayout
+                Dim firstCell As GridCell = CType(selectedCells(0), GridCell)
+                dragLayout = GetDataLayout(True, True)
+                selectedRowCount = GetRowsWithSelectedCells().Count
+                selectedColumnCount = GetColumnsWithSelectedCells().Count
+                _dragDropCellInfo = New DragDropCellInfo(Me, dragLayout, firstCell.RowIndex, firstCell.ColumnIndex, selectedRowCount, selectedColumnCount, _selectStartInfo)
+            ElseIf selectedRows.Count > 0 Then
+                _dragDropRowInfo = New DragDropRowInfo(Me, selectedRows, _selectStartInfo)
+            ElseIf selectedColumns.Count > 0 Then
+                _dragDropColInfo = New DragDropColumnInfo(Me, selectedColumns, _selectStartInfo)
+            End If
+        End If
+        ' The effect starts as None and is left to the later drag events to decide.
+        drgevent.Effect = DragDropEffects.None
+        Refresh()
+    End Sub
+End Class
