@@ -614,7 +614,7 @@ Public Class AppInfoSettings
                     If Not IsNothing(s) AndAlso Not IsNothing(s.Value) Then
                         Dim sTheme As String = s.Value
                         Dim tvalu As String = ThemeSettings.GetThemeValue(optionName, sTheme)
-                        If Not IsNothing(tvalu) OrElse tvalu = "" Then
+                        If Not IsNothing(tvalu) AndAlso tvalu <> "" Then
                             valu = tvalu
                         End If
                     End If

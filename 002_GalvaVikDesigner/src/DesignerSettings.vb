@@ -517,9 +517,9 @@ Public Class DesignerSettings
                 _SaveRecord = GetBooleanSetting(ConfigurationKey.SaveButton, _SaveRecord)
                 _EditRefreshRecord = GetBooleanSetting(ConfigurationKey.EditRefreshRecord, _EditRefreshRecord)
                 _EditResetFilters = GetBooleanSetting(ConfigurationKey.EditPanelResetFilters, _EditResetFilters)
-                _EditRecordRowShow = GetBooleanSetting(ConfigurationKey.ShowRecordRowShow, _ShowRecordRowShow)
-                _EditRecordRowEdit = GetBooleanSetting(ConfigurationKey.ShowRecordRowEdit, _ShowRecordRowEdit)
-                _EditRecordRowDelete = GetBooleanSetting(ConfigurationKey.ShowRecordRowDelete, _ShowRecordRowDelete)
+                _EditRecordRowShow = GetBooleanSetting(ConfigurationKey.EditRecordRowShow, _EditRecordRowShow)
+                _EditRecordRowEdit = GetBooleanSetting(ConfigurationKey.EditRecordRowEdit, _EditRecordRowEdit)
+                _EditRecordRowDelete = GetBooleanSetting(ConfigurationKey.EditRecordRowDelete, _EditRecordRowDelete)
 
                 'Show Record
                 _ShowTablePanelStyle = GetSetting(ConfigurationKey.ShowTablePanelStyle)
@@ -614,7 +614,7 @@ Public Class DesignerSettings
         If IsNothing(_appSettingsEditor) Then
             Return False
         End If
-        Dim item As AppSettingsItem = _appSettingsEditor.GetItem(key)
+        Dim item As AppSettingsItem = _appSettingsEditor.Item(key.ToString)
         If IsNothing(item) Then
             Return False
         Else
@@ -2860,7 +2860,7 @@ Public Class DesignerSettings
             Return _ShowTablePanelHeading
         End Get
         Set(ByVal value As Boolean)
-            _ShowTablePanelHeading = True
+            _ShowTablePanelHeading = value
             UpdateSetting(ConfigurationKey.ShowTablePanelHeading, value.ToString)
         End Set
     End Property
@@ -2891,7 +2891,7 @@ Public Class DesignerSettings
             Return _EditTablePanelHeading
         End Get
         Set(ByVal value As Boolean)
-            _EditTablePanelHeading = True
+            _EditTablePanelHeading = value
             UpdateSetting(ConfigurationKey.EditTablePanelHeading, value.ToString)
         End Set
     End Property

@@ -203,8 +203,8 @@ Public Module SharedUtils
     End Function
 
     Public Sub WriteTextFile(ByVal filename As String, ByVal text As String, Optional ByVal append As Boolean = False, Optional ByVal canOverride As Boolean = True)
-        ' This keeps the trailing backslash. For "C:\App\x.txt" the folder is "C:\App\".
-        Dim dir As String = Left(filename, InStrRev(filename, "\"))
+        ' For "C:\App\x.txt" the folder is "C:\App".
+        Dim dir As String = Path.GetDirectoryName(filename)
         If Not IO.Directory.Exists(dir) Then
             IO.Directory.CreateDirectory(dir)
         End If
@@ -267,7 +267,7 @@ Public Module SharedUtils
     End Sub
 
     Public Sub WriteXmlFile(ByVal filename As String, ByVal xmlDoc As XmlDocument)
-        Dim dir As String = Left(filename, InStrRev(filename, "\"))
+        Dim dir As String = Path.GetDirectoryName(filename)
         If Not IO.Directory.Exists(dir) Then
             IO.Directory.CreateDirectory(dir)
         End If
@@ -301,7 +301,7 @@ Public Module SharedUtils
     End Function
 
     Public Sub WriteXmlFile(ByVal filename As String, ByVal xmlDoc As XmlDocument, ByVal enc As Encoding)
-        Dim dir As String = Left(filename, InStrRev(filename, "\"))
+        Dim dir As String = Path.GetDirectoryName(filename)
         If Not IO.Directory.Exists(dir) Then
             IO.Directory.CreateDirectory(dir)
         End If
@@ -419,7 +419,7 @@ Public Module SharedUtils
     Public Function GetDesignerImages(ByVal directoryName As String, ByVal fileName As String) As String
         ' designer code path
         Dim codePath As String = GetCodePath()
-        codePath = Path.Combine(codePath, "Designer\DesignerUI\Images")
+        codePath = Path.Combine(codePath, "Designer", "DesignerUI", "Images")
         If Not IsNothing(directoryName) AndAlso directoryName <> "" Then ' designer directory
             codePath = Path.Combine(codePath, directoryName.Trim("\"))
         End If
@@ -673,7 +673,7 @@ Public Module SharedUtils
     End Function
 
     Public Function GetThemeThumbnailPath(ByVal themeName As String) As String
-        Dim newp As String = GetDesignThemesPath(themeName, SharedUtils.DESIGN_THEMES_THUMNAILS & "\PageStyle.gif")
+        Dim newp As String = GetDesignThemesPath(themeName, Path.Combine(SharedUtils.DESIGN_THEMES_THUMNAILS, "PageStyle.gif"))
         ' A theme without a thumbnail gets the shared no-image picture, so callers always receive
         ' a path.
         If Not System.IO.File.Exists(newp) Then
@@ -712,13 +712,13 @@ Public Module SharedUtils
 
         ' Versions before 5.2 have app styles in the Styles dir
         If isTooOld Then
-            baseStylesPath = appDir & "\Styles\Style.css"
+            baseStylesPath = Path.Combine(appDir, "Styles", "Style.css")
         ElseIf isTooNew Then
-            baseStylesPath = appDir & "\Styles\BaseStyles.css"
+            baseStylesPath = Path.Combine(appDir, "Styles", "BaseStyles.css")
         Else
             ' This uses the app's current "Theme" option. With no option set, the theme part of
             ' the path is empty.
-            baseStylesPath = appDir & "\App_Themes\" & AppInfoSettings.Current.GetOptionString("Theme", Nothing, "") & "\BaseStyles.css"
+            baseStylesPath = Path.Combine(appDir, "App_Themes", AppInfoSettings.Current.GetOptionString("Theme", Nothing, ""), "BaseStyles.css")
         End If
 
         If Not File.Exists(baseStylesPath) Then Return False
@@ -786,14 +786,8 @@ Public Module SharedUtils
 #End Region
 #Region "Key Board Shortcut Utilities"
     Public Function IsCtrlKeyDown() As Boolean
-        Const VK_LCONTROL As Long = &HA2
-        Const VK_RCONTROL As Long = &HA3
-        ' A negative result means the high bit is set, meaning the key is down. GetKeyState
-        ' reports the state as of the message being processed, not the live keyboard. The left and
-        ' right Control keys are checked separately.
-        If (GetKeyState(VK_LCONTROL) < 0) OrElse (GetKeyState(VK_RCONTROL) < 0) Then Return True Else Return False
+        ' Either Control key counts.
+        If (Control.ModifierKeys And Keys.Control) = Keys.Control Then Return True Else Return False
     End Function
-
-    Private Declare Function GetKeyState Lib "user32" (ByVal nVirtKey As Long) As Integer
 #End Region
 End Module
