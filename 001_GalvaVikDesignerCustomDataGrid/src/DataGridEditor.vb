@@ -259,7 +259,7 @@ Public Class DataGridEditor
         Return dataGridView.GetDataLayout(False, False)
     End Function
 
-    Public ReadOnly Property Position() As Parser.Position
+    Public ReadOnly Property Position() As Position
         Get
             If dataGridView IsNot Nothing Then
                 Return dataGridView.Position

@@ -747,7 +747,7 @@ Partial Public Class Grid
         Get
             ' The host answers during the event by setting ReturnObj. If it stays Nothing,
             ' Convert.ToBoolean gives False.
-            Dim gridCommand As New Grid.DataGridCommand(CommandType.CanCut, Me)
+            Dim gridCommand As New DataGridCommand(CommandType.CanCut, Me)
             RaiseEvent SendCommand(gridCommand)
             Return Convert.ToBoolean(gridCommand.ReturnObj)
         End Get

@@ -616,7 +616,7 @@ Partial Public Class Grid
 
         Dim toRows As ArrayList = GetRows(toRow, rowCount)
         Dim i As Integer
-        For i = 0 To SelectedRows.Count - 1
+        For i = 0 To rowCount - 1
             ' 设置属性.
             DirectCast(toRows(i), GridRow).SetAttributes(DirectCast(attributes(i), AttributeType()), False)
         Next i

@@ -1,5 +1,6 @@
 Option Strict On
 Imports GalvaVik.CSharpUtilities.MenuManagers
+Imports GalvaVik.Designer.AttributeEditor
 
 Partial Public Class Grid
     Inherits DataGridView

@@ -3,6 +3,7 @@ Imports GalvaVik.CSharpUtilities.MenuManagers
 Imports GalvaVik.CSharpUtilities
 Imports GalvaVik.LayoutDefinition
 Imports GalvaVik.Parser
+Imports GalvaVik.Designer.AttributeEditor
 Imports GalvaVik.PropertyPages
 Imports GalvaVik.DesignerWindow
 Imports System.Runtime.CompilerServices

@@ -66,8 +66,8 @@ Partial Public Class Grid
         Return _layoutMgr.RowSections(index)
     End Function
 
-    Public Function GetSectionHeaderRow(ByVal section As RowSectionType) As GridLayout.GridRow
-        For Each gridrow As GridLayout.GridRow In Rows
+    Public Function GetSectionHeaderRow(ByVal section As RowSectionType) As GridRow
+        For Each gridrow As GridRow In Rows
             If gridrow.IsSectionHeader AndAlso (GetRowSection(gridrow) = section) Then
                 Return gridrow
             End If
@@ -75,7 +75,7 @@ Partial Public Class Grid
         Return Nothing
     End Function
 
-    Public Function GetRowSection(ByVal row As GridLayout.GridRow) As RowSectionType
+    Public Function GetRowSection(ByVal row As GridRow) As RowSectionType
         Return GetCellSection(row.Cells(0))
     End Function
 
@@ -97,7 +97,7 @@ Partial Public Class Grid
         End If
 
         ' Rows above the first header keep index -1.
-        For Each row As GridLayout.GridRow In Rows
+        For Each row As GridRow In Rows
             If row.IsSectionHeader Then
                 index += 1
             End If
@@ -800,7 +800,7 @@ Partial Public Class Grid
     Public Function GetColumns(ByVal colIndex As Integer, ByVal colCount As Integer) As ArrayList
         Dim cols As New ArrayList
         For i As Integer = colIndex To colIndex + colCount - 1
-            If colIndex >= 0 AndAlso colIndex < ColumnCount Then
+            If i >= 0 AndAlso i < ColumnCount Then
                 cols.Add(Columns(i))
             End If
         Next
@@ -818,7 +818,7 @@ Partial Public Class Grid
     Public Function GetRows(ByVal rowIndex As Integer, ByVal rowCount As Integer) As ArrayList
         Dim rows As New ArrayList
         For i As Integer = rowIndex To rowIndex + rowCount - 1
-            If rowIndex >= 0 AndAlso rowIndex < Me.RowCount Then
+            If i >= 0 AndAlso i < Me.RowCount Then
                 rows.Add(Me.Rows(i))
             End If
         Next

@@ -10,8 +10,6 @@ Partial Public Class Grid
 
 #Region "Variables and Declarations"
 
-    Private Declare Function GetKeyState Lib "user32" (ByVal nVirtKey As Long) As Integer
-
 #End Region
 
 #Region "Hit test methods"
@@ -241,10 +239,8 @@ Partial Public Class Grid
     End Property
 
     Public Function IsShiftKeyDown() As Boolean
-        ' GetKeyState sets the high-order bit while the key is down, which makes the result
-        ' negative.
-        If GetKeyState(System.Windows.Forms.Keys.LShiftKey) < 0 OrElse _
-            GetKeyState(System.Windows.Forms.Keys.RShiftKey) < 0 Then
+        ' ModifierKeys holds the modifier keys down at this moment, either Shift key giving Shift.
+        If (Control.ModifierKeys And Keys.Shift) = Keys.Shift Then
             Return True
         Else
             Return False
@@ -252,8 +248,7 @@ Partial Public Class Grid
     End Function
 
     Public Function IsCtrlKeyDown() As Boolean
-        If GetKeyState(System.Windows.Forms.Keys.LControlKey) < 0 OrElse _
-            GetKeyState(System.Windows.Forms.Keys.RControlKey) < 0 Then
+        If (Control.ModifierKeys And Keys.Control) = Keys.Control Then
             Return True
         Else
             Return False

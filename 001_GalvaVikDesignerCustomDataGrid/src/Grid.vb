@@ -37,8 +37,6 @@ Partial Public Class Grid
 
     Private _rows As ArrayList
 
-    Private Declare Function GetKeyState Lib "user32" (ByVal nVirtKey As Long) As Integer
-
     Private cellMenu As CellMenu
     Private sectionHeaderMenu As SectionHeaderMenu
     Private columnHeaderMenu As ColumnHeaderMenu
@@ -263,12 +261,11 @@ Partial Public Class Grid
             Focus()
         End If
         ' While Focus is running, the requested address is replaced with the current cell's
-        ' own address (or -1, -1 when there is none), so gaining focus never changes the
-        ' selection.
+        ' own address (or refused when there is none, as Mono reads the requested row once
+        ' the call succeeds), so gaining focus never changes the selection.
         If _stopResetCurrentCell Then
             If CurrentCell Is Nothing Then
-                columnIndex = -1
-                rowIndex = -1
+                Return False
             Else
                 columnIndex = CurrentCell.ColumnIndex
                 rowIndex = CurrentCell.RowIndex

@@ -224,6 +224,7 @@ Public Class GridCell
             If SpannedBy.CellSpan + SpannedBy.ColumnIndex = ColumnIndex + 1 Then
                 cellBorder.Right = True
             End If
+            cellBorder.Cell = Me
             Return cellBorder
         End Get
     End Property

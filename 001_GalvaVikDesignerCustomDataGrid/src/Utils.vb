@@ -1,7 +1,7 @@
 Imports System.Collections
 Imports System.Web.UI
 Imports GalvaVik.DesignerUI
-Imports CSharpUtilities
+Imports GalvaVik.CSharpUtilities
 
 ''' <summary>
 ''' Unknown stands both for "no text-align set" and for a selection with mixed alignments.
@@ -65,6 +65,24 @@ Public Enum CommandType
     UpdateSaveCode
     ZoomIn
     ZoomOut
+    CanCut
+    CanEditCopy
+    CanEditPaste
+    CopyCells
+    PasteCells
+    CreateTabContainer
+    DoubleClickTag
+    GetCodeTabs
+    GetNewID
+    NewGUID
+    ProcessAttributeID
+    OpenRenameTagDialog
+    GetPropertyMenu
+    GetQueryMenu
+    GetTagPropertyVisible
+    GetEnableExpressionActionMI
+    GetVisibleExpressionActionMI
+    GetCssClassExpressionActionMI
 End Enum
 
 
