@@ -233,19 +233,19 @@ Public Class ComponentAttributeGroup
     ''' Create or update attribute
     ''' </summary>
     Public Function CreateOrUpdateAttribute(ByVal name As String, ByVal value As GalvaVik.Designer.Cdf.Generated.PaginationType) As Boolean
-        CreateOrUpdateAttribute(name, System.Enum.GetName(GetType(PaginationType), value))
+        Return CreateOrUpdateAttribute(name, System.Enum.GetName(GetType(PaginationType), value))
     End Function
     Public Function CreateOrUpdateAttribute(ByVal name As String, ByVal value As GalvaVik.Designer.Cdf.Generated.FieldStatisticScope) As Boolean
-        CreateOrUpdateAttribute(name, System.Enum.GetName(GetType(FieldStatisticScope), value))
+        Return CreateOrUpdateAttribute(name, System.Enum.GetName(GetType(FieldStatisticScope), value))
     End Function
     Public Function CreateOrUpdateAttribute(ByVal name As String, ByVal value As GalvaVik.Designer.Cdf.Generated.FieldStatisticType) As Boolean
-        CreateOrUpdateAttribute(name, System.Enum.GetName(GetType(FieldStatisticType), value))
+        Return CreateOrUpdateAttribute(name, System.Enum.GetName(GetType(FieldStatisticType), value))
     End Function
     Public Function CreateOrUpdateAttribute(ByVal name As String, ByVal value As GalvaVik.Designer.Cdf.Generated.FieldValueStyleType) As Boolean
-        CreateOrUpdateAttribute(name, System.Enum.GetName(GetType(FieldValueStyleType), value))
+        Return CreateOrUpdateAttribute(name, System.Enum.GetName(GetType(FieldValueStyleType), value))
     End Function
     Public Function CreateOrUpdateAttribute(ByVal name As String, ByVal value As GalvaVik.Designer.Cdf.Generated.ComponentType) As Boolean
-        CreateOrUpdateAttribute(name, System.Enum.GetName(GetType(ComponentType), value))
+        Return CreateOrUpdateAttribute(name, System.Enum.GetName(GetType(ComponentType), value))
     End Function
 
     ''' <summary>

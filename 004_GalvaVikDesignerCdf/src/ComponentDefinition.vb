@@ -760,7 +760,7 @@ Public Class ComponentDefinition
         If ImageFieldValue Is Nothing Then Return Nothing
 
         For Each attributeGroup As ComponentAttributeGroup In subComponentAttributeGroups.Values
-            If attributeGroup.GetAttribute("Type") = "FieldValue" AndAlso attributeGroup.GetAttribute("InsideControl") = panelControlName AndAlso attributeGroup.IsAttributePresent("FieldDisplayStyle") AndAlso attributeGroup.GetAttribute("FieldDisplayStyle") = "Image" Then
+            If attributeGroup.GetAttribute("Type") = "FieldValue" AndAlso attributeGroup.GetAttribute("InsideControl") = panelControlName AndAlso attributeGroup.IsAttributePresent("FieldDisplayStyle") AndAlso attributeGroup.GetAttribute("FieldDisplayStyle") = "Image" AndAlso attributeGroup.IsAttributePresent("Field") AndAlso attributeGroup.GetAttribute("Field") = fieldName Then
                 Return attributeGroup
             End If
         Next
@@ -772,7 +772,7 @@ Public Class ComponentDefinition
         If FileFieldValue Is Nothing Then Return Nothing
 
         For Each attributeGroup As ComponentAttributeGroup In subComponentAttributeGroups.Values
-            If attributeGroup.GetAttribute("Type") = "FieldValue" AndAlso attributeGroup.GetAttribute("InsideControl") = panelControlName AndAlso attributeGroup.IsAttributePresent("FieldDisplayStyle") AndAlso attributeGroup.GetAttribute("FieldDisplayStyle") = "FileUpload" Then
+            If attributeGroup.GetAttribute("Type") = "FieldValue" AndAlso attributeGroup.GetAttribute("InsideControl") = panelControlName AndAlso attributeGroup.IsAttributePresent("FieldDisplayStyle") AndAlso attributeGroup.GetAttribute("FieldDisplayStyle") = "FileUpload" AndAlso attributeGroup.IsAttributePresent("Field") AndAlso attributeGroup.GetAttribute("Field") = fieldName Then
                 Return attributeGroup
             End If
         Next
@@ -869,10 +869,9 @@ Public Class ComponentDefinition
         End If
 
         For Each searchButtonAttributeGroup In subComponentAttributeGroups.Values
-            ' AndAlso binds tighter than OrElse. A group matches when its Type is "Button", or
-            ' when its Button-CommandName property is "Search"; panelControlName only gates
-            ' the empty case.
-            If searchButtonAttributeGroup.GetAttribute("Type") = "Button" OrElse searchButtonAttributeGroup.IsPropertyExists("Button-CommandName", False) AndAlso searchButtonAttributeGroup.GetPropertyString("Button-CommandName", False) = "Search" Then
+            ' A group matches when its Type is "Button", or when its Button-CommandName property
+            ' is "Search", and it is inside the given panel.
+            If (searchButtonAttributeGroup.GetAttribute("Type") = "Button" OrElse searchButtonAttributeGroup.IsPropertyExists("Button-CommandName", False) AndAlso searchButtonAttributeGroup.GetPropertyString("Button-CommandName", False) = "Search") AndAlso searchButtonAttributeGroup.IsAttributePresent("InsideControl") AndAlso searchButtonAttributeGroup.GetAttribute("InsideControl") = panelControlName Then
                 lstSearchButtons.Add(searchButtonAttributeGroup)
             End If
         Next

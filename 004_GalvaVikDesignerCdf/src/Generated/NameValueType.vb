@@ -1,0 +1,20 @@
+Option Strict Off
+Option Explicit On
+
+Namespace Generated
+    ''' <summary>
+    ''' A named text value: a compositor attribute, a record info value or a where-clause entry.
+    ''' A Value of Nothing is not written and reads back as Nothing.
+    ''' </summary>
+    <System.SerializableAttribute(), System.Xml.Serialization.XmlTypeAttribute(Namespace:="http://www.galvavik.com/designer")> _
+Public Class NameValueType
+
+    '''<remarks/>
+    <System.Xml.Serialization.XmlAttributeAttribute()> _
+    Public Property Name() As String
+
+    '''<remarks/>
+    <System.Xml.Serialization.XmlAttributeAttribute()> _
+    Public Property Value() As String
+End Class
+End Namespace
