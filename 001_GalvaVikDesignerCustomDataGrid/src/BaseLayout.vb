@@ -52,7 +52,6 @@ Public Class BaseLayout
         Dim result As DataLayout = Nothing
         Dim rows As New ArrayList
         For Each layout As DataLayout In layouts
-            If layout Is Nothing Then Continue For
             Dim copy As DataLayout = layout.Clone()
             If result Is Nothing Then result = copy
             If copy.Row Is Nothing Then Continue For

@@ -111,7 +111,7 @@ Partial Public Class Grid
     Public Function GetFirstSelectedCellLocation() As Point
         For row As Integer = 0 To Rows.Count - 1
             For col As Integer = 0 To Rows(row).Cells.Count - 1
-                If Rows(row).Cells(col).Selected Then
+                If CType(Rows(row).Cells(col), GridCell).Selected Then
                     Return New Point(col, row)
                 End If
             Next

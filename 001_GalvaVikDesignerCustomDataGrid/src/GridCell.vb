@@ -242,7 +242,10 @@ Public Class GridCell
             End If
         End Set
     End Property
-    Public Overrides Property Selected() As Boolean
+    ' Shadows, not Overrides: Mono's DataGridView reads and clears cells' Selected through the
+    ' base property (ClearSelection runs whenever the current cell is set to Nothing), which
+    ' would wipe the grid's own selection.
+    Public Shadows Property Selected() As Boolean
         Get
             Return _selected
         End Get

@@ -21,9 +21,10 @@ Public Class GridColumn
     End Property
 
     ''' <summary>
-    ''' Kept apart from the base flag, so selecting columns works whatever the SelectionMode.
+    ''' Kept apart from the base flag (Shadows, as GridCell's), so selecting columns works
+    ''' whatever the SelectionMode and the base DataGridView never reads or clears it.
     ''' </summary>
-    Public Overrides Property Selected() As Boolean
+    Public Shadows Property Selected() As Boolean
         Get
             Return _selected
         End Get

@@ -22,10 +22,10 @@ Public Class GridRow
     End Property
 
     ''' <summary>
-    ''' Kept apart from the base flag, so selecting rows works whatever the SelectionMode and
-    ''' never selects the base cells.
+    ''' Kept apart from the base flag (Shadows, as GridCell's), so selecting rows works whatever
+    ''' the SelectionMode and the base DataGridView never reads or clears it.
     ''' </summary>
-    Public Overrides Property Selected() As Boolean
+    Public Shadows Property Selected() As Boolean
         Get
             Return _selected
         End Get
