@@ -21,7 +21,7 @@ Public Class CustomDataGridViewRow
 
     Public Function GetRowControl() As RowControl
         Dim rowCt As New RowControl()
-        rowCt.RowAttributes = _attributes
+        rowCt.RowAttributes = AttributeType.Clone(_attributes)
         Return rowCt
     End Function
 
