@@ -12,7 +12,9 @@ Public Class MainForm
     Inherits Form
 
     Private WithEvents editor As New DataGridEditor()
+    Private _toolbox As New Toolbox()
     Private _layoutFile As String = ""
+    Private _definition As LayoutDefinition
     Private _layoutManager As BaseLayout
     Private _commands As GridCommands
 
@@ -20,16 +22,15 @@ Public Class MainForm
         Dim gridKind As GridType = GridType.TableControlDataView
         If args.Length > 1 Then gridKind = CType([Enum].Parse(GetType(GridType), args(1), True), GridType)
 
-        Dim definition As LayoutDefinition
         If args.Length > 0 Then
             _layoutFile = Path.GetFullPath(args(0))
-            definition = LayoutDefinition.GetFromXML(_layoutFile)
+            _definition = LayoutDefinition.GetFromXML(_layoutFile)
         Else
-            definition = New GridLayout(gridKind, Nothing).GetPrototype()
+            _definition = New GridLayout(gridKind, Nothing).GetPrototype()
         End If
 
         Dim sections As New ArrayList
-        For Each layout As DataLayout In definition.DataLayout
+        For Each layout As DataLayout In _definition.DataLayout
             sections.Add(New LayoutSection(layout, ""))
         Next
         _layoutManager = New BaseLayout(New GridLayout(gridKind, DirectCast(sections.ToArray(GetType(LayoutSection)), LayoutSection()), True))
@@ -38,6 +39,10 @@ Public Class MainForm
         _commands = New GridCommands(editor)
         editor.Dock = DockStyle.Fill
         Controls.Add(editor)
+        Controls.Add(_toolbox)
+        Controls.Add(New EditMenu(editor))
+        ' The grid's menus offer no table attributes; the program's menu does.
+        Controls.OfType(Of EditMenu)().First().Items.Add(New ToolStripMenuItem("&Layout", Nothing, New ToolStripMenuItem("&Table Attributes...", Nothing, AddressOf editor.CurrentGrid.tableAttributesMI_Click)))
         LoadWindowSettings()
     End Sub
 
@@ -53,11 +58,35 @@ Public Class MainForm
 
     Private Sub editor_SendCommand(ByVal command As DataGridCommand) Handles editor.SendCommand
         _commands.Answer(command)
+        ' The grid stores a new page directive after this handler and raises no LayoutChanged for it.
+        If command.CommandType = CommandType.PageDirective AndAlso command.ReturnObj IsNot Nothing Then BeginInvoke(New MethodInvoker(AddressOf SaveLayout))
     End Sub
 
     Private Sub editor_RemoveFromGrid(ByVal e As RemoveFromGridEventArgs) Handles editor.RemoveFromGrid
-        _commands.ReleaseIds(e.Ids)
+        _commands.ReleaseIds(e)
     End Sub
+
+    Private Sub editor_NewControlDropping(ByVal e As DropEventArgs) Handles editor.NewControlDropping
+        Toolbox.Fill(e, _commands)
+    End Sub
+
+    Private Sub editor_LayoutChanged(ByVal e As LayoutChangedArgs) Handles editor.LayoutChanged
+        SaveLayout()
+    End Sub
+
+    ''' <summary>
+    ''' Writes the edited layout back to the layout file the program was started on. Nothing is
+    ''' written when it shows the prototype.
+    ''' </summary>
+    Private Sub SaveLayout()
+        If _layoutFile <> "" Then LayoutFile.Save(_layoutFile, _definition, editor.GetDataLayout(False))
+    End Sub
+
+    Friend ReadOnly Property Commands() As GridCommands
+        Get
+            Return _commands
+        End Get
+    End Property
 
     Private Sub LoadWindowSettings()
         Dim settings As DesignerSettings = DesignerSettings.Current

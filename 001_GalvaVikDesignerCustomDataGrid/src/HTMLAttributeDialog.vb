@@ -24,6 +24,7 @@ Namespace Global.GalvaVik.Designer.AttributeEditor
         Private WithEvents btnRemove As Button
         Private WithEvents lnkReference As LinkLabel
         Private WithEvents lnkHelp As LinkLabel
+        Private ReadOnly _tips As New ToolTip()
 
         Public Sub New()
             Size = New Size(420, 340)
@@ -86,23 +87,25 @@ Namespace Global.GalvaVik.Designer.AttributeEditor
             End Set
         End Property
 
-        ''' <summary>Page describing the tag's attributes, opened by the "HTML reference" link.</summary>
+        ''' <summary>Page describing the tag's attributes, opened by the "HTML reference" link, which shows it as its tip.</summary>
         Public Property ReferenceURL() As String
             Get
                 Return _referenceURL
             End Get
             Set(ByVal value As String)
                 _referenceURL = value
+                _tips.SetToolTip(lnkReference, value)
             End Set
         End Property
 
-        ''' <summary>Help page opened by the "Help" link.</summary>
+        ''' <summary>Help page opened by the "Help" link, which shows it as its tip.</summary>
         Public Property HelpURL() As String
             Get
                 Return _helpURL
             End Get
             Set(ByVal value As String)
                 _helpURL = value
+                _tips.SetToolTip(lnkHelp, value)
             End Set
         End Property
 
