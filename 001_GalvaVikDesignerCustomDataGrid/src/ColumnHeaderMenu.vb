@@ -162,10 +162,10 @@ Public Class ColumnHeaderMenu
         rightColumn = _grid.GetSelectedRightColumn()
 
         ' Align and cell attributes need both edge columns free of merges leaving the selection,
-        ' and every section empty. Each Nothing check runs before its member access.
+        ' and a section holding rows. Each Nothing check runs before its member access.
         If Not leftColumn Is Nothing AndAlso Not leftColumn.HasCellMergeToLeft AndAlso _
             Not rightColumn Is Nothing AndAlso Not rightColumn.HasCellMergeToRight AndAlso _
-            _grid.IsAllSectionEmpty Then
+            Not _grid.IsAllSectionEmpty Then
             alignMI.Enabled = True
             cellAttributesMI.Enabled = True
 

@@ -466,6 +466,17 @@ Partial Public Class Grid
     'DRAG AND DROP HANDLERS OVER
 
 #Region " KeyDown "
+    ''' <summary>
+    ''' Tab and Enter, with or without Shift, go to OnKeyDown as the arrows do. Mono's DataGridView
+    ''' would otherwise take them as dialog keys and move its own current cell past the selection.
+    ''' </summary>
+    Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
+        If (keyData And Not Keys.Shift) = Keys.Tab OrElse (keyData And Not Keys.Shift) = Keys.Enter Then
+            Return True
+        End If
+        Return MyBase.IsInputKey(keyData)
+    End Function
+
     Protected Overrides Sub OnKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
         ' Init and layout stay suspended for the whole key handling and are resumed at the end.
         ' The method has no early exit.

@@ -189,7 +189,8 @@ Partial Public Class Grid
         ' mousePos must be in grid client coordinates, because cellRect is in grid coordinates
         ' and contentRect is relative to the cell.
         Dim relativeY As Integer = mousePos.Y - (cellRect.Top + contentRect.Top)
-        Dim relativeX As Integer = mousePos.X - (cellRect.Left + contentRect.Left)
+        ' As in GridCell.GetTagIndexUnderMouse, X is measured from where the text is painted.
+        Dim relativeX As Integer = mousePos.X - (cellRect.Left + cell.Style.Padding.Left + 1)
 
         If (relativeY > 0) AndAlso (relativeY < contentRect.Height) Then
             ' Math.Round rounds halves to even. With alignTo 20, relativeY 31 gives 1.55 → 2,

@@ -31,6 +31,7 @@ Partial Public Class Grid
     Private _dragDropRowInfo As DragDropRowInfo
     Private _dragDropCellInfo As DragDropCellInfo
     Private _movingTag As Boolean = False
+    Private _collapseSelectionOnMouseUp As Boolean = False
     Private _stopResetCurrentCell As Boolean = False
     Private _updateQuickEditorFunc As UpdateQuickEditorDelegate
     Private _htmlAttributeDlg As HTMLAttributeDialog
@@ -274,6 +275,15 @@ Partial Public Class Grid
         Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
     End Function
 
+    Protected Overrides Sub OnCurrentCellChanged(ByVal e As EventArgs)
+        MyBase.OnCurrentCellChanged(e)
+        ' LoadLayout clears _selectStartInfo first, so only a current cell picked on a loaded grid
+        ' is reported.
+        If Not _selectStartInfo Is Nothing Then
+            RaiseEvent CellChanged()
+        End If
+    End Sub
+
     Public Shadows Sub Focus()
         If Not Me.Focused Then
             ' The flag is raised only around the base Focus call, so any current-cell change
@@ -289,6 +299,160 @@ Partial Public Class Grid
         Dim menuItem As New ToolStripMenuItem()
     End Function
 
+    ''' <summary>
+    ''' A left press selects what is under the mouse (see SelectUnderMouse), Shift extending the
+    ''' selection from its start. A press inside a selection of several cells, rows or columns keeps
+    ''' it for the drag that OnMouseMove starts, and the mouse-up narrows it if no drag came. A right
+    ''' press records what is under the mouse for the menu handlers, selecting it first when it is
+    ''' not selected, and the mouse-up shows the menu for it.
+    ''' </summary>
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        ' Edits still pending in the cell editor go into their cell before the press acts on it.
+        If Not _updateQuickEditorFunc Is Nothing Then
+            _updateQuickEditorFunc(True)
+        End If
+        ' Mono's DataGridView moves the current cell on a press of any button, so only the left
+        ' one goes to it; a right press leaves the current cell alone.
+        If e.Button = MouseButtons.Left Then
+            MyBase.OnMouseDown(e)
+        End If
+        Dim hitInfo As HitTestInfo = HitTest(e.X, e.Y)
+        Dim tagUnderMouse As Parser.Tag = Nothing
+        If Not GetCell(hitInfo) Is Nothing Then
+            tagUnderMouse = GetCell(hitInfo).GetTagUnderMouse(e.Location)
+        End If
+        _collapseSelectionOnMouseUp = False
+        If e.Button = MouseButtons.Right Then
+            _rightMouseDownInfo = hitInfo
+            _rightMouseDownTag = tagUnderMouse
+            _rightMouseDownPoint = e.Location
+            ' The menus act on the selection. A tag pressed in a single selected cell becomes its
+            ' selected tag, as with the left button.
+            If Not IsSelectedUnderMouse(hitInfo) OrElse (Not tagUnderMouse Is Nothing AndAlso Not IsMultipleCellSelected()) Then
+                SelectUnderMouse(hitInfo, e.Location, False)
+            End If
+        ElseIf e.Button = MouseButtons.Left Then
+            If Not IsShiftKeyDown() AndAlso tagUnderMouse Is Nothing AndAlso IsSelectedUnderMouse(hitInfo) AndAlso _
+                    (IsMultipleCellSelected() OrElse GetSelectedRows().Count > 1 OrElse GetSelectedColumns().Count > 1) Then
+                _selectStartInfo = hitInfo
+                _draggedGenTagName = Nothing
+                _collapseSelectionOnMouseUp = True
+            Else
+                SelectUnderMouse(hitInfo, e.Location, IsShiftKeyDown())
+            End If
+            ' Row offset in X and column offset in Y of the pressed cell from the top-left selected
+            ' cell, where a dragged block is taken from.
+            Dim upperLeftCell As GridCell = GetUpperLeftSelectedCell()
+            If Not GetCell(hitInfo) Is Nothing AndAlso Not upperLeftCell Is Nothing Then
+                _draggingCellOffset = New Point(hitInfo.RowIndex - upperLeftCell.RowIndex, hitInfo.ColumnIndex - upperLeftCell.ColumnIndex)
+            End If
+        End If
+        Refresh()
+        RaiseCurrentTagChangedIfNecessary(False)
+    End Sub
+
+    Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+        MyBase.OnMouseUp(e)
+        If e.Button = MouseButtons.Left AndAlso _collapseSelectionOnMouseUp Then
+            _collapseSelectionOnMouseUp = False
+            SelectUnderMouse(_selectStartInfo, e.Location, False)
+            Refresh()
+            RaiseCurrentTagChangedIfNecessary(False)
+        ElseIf e.Button = MouseButtons.Right AndAlso Not _rightMouseDownInfo Is Nothing Then
+            ' A section header row, its header included, has its own menu.
+            Dim menu As ContextMenuStrip = Nothing
+            Dim row As GridRow = GetRow(_rightMouseDownInfo.RowIndex)
+            If Not row Is Nothing AndAlso row.IsSectionHeader Then
+                menu = sectionHeaderMenu
+            ElseIf Not GetCell(_rightMouseDownInfo) Is Nothing Then
+                menu = cellMenu
+            ElseIf Not GetRowHeaderCell(_rightMouseDownInfo) Is Nothing Then
+                menu = rowHeaderMenu
+            ElseIf Not GetColumnHeaderCell(_rightMouseDownInfo) Is Nothing Then
+                menu = columnHeaderMenu
+            End If
+            If Not menu Is Nothing Then
+                menu.Show(Me, _rightMouseDownPoint)
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' True when what the hit is on is selected: a cell by itself (not through its row or column),
+    ''' a row or column header by its row or column.
+    ''' </summary>
+    Private Function IsSelectedUnderMouse(ByVal hitInfo As HitTestInfo) As Boolean
+        If Not GetCell(hitInfo) Is Nothing Then
+            Return GetCell(hitInfo).Selected
+        ElseIf Not GetRowHeaderCell(hitInfo) Is Nothing Then
+            Return GetRow(hitInfo.RowIndex).Selected
+        ElseIf Not GetColumnHeaderCell(hitInfo) Is Nothing Then
+            Return GetColumn(hitInfo.ColumnIndex).Selected
+        End If
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' A cell selects its whole merged area, becomes current through the cell owning the area and
+    ''' selects the tag under the mouse in it (none on its blank part). A row or column header
+    ''' selects its row or column. With extend, the cells, rows or columns from the selection start
+    ''' to the hit are selected instead (a pressed cell still becoming current) and the start stays,
+    ''' unless they would cross a section header. A section header row, cell or header, selects
+    ''' nothing and only its cell becomes current. The corner and the empty area select nothing.
+    ''' </summary>
+    Private Sub SelectUnderMouse(ByVal hitInfo As HitTestInfo, ByVal mousePos As Point, ByVal extend As Boolean)
+        Dim cell As GridCell = GetCell(hitInfo)
+        Dim startInfo As HitTestInfo = _selectStartInfo
+        Dim topIndex, count As Integer
+        _draggedGenTagName = Nothing
+        If Not GetRow(hitInfo.RowIndex) Is Nothing AndAlso GetRow(hitInfo.RowIndex).IsSectionHeader Then
+            ClearAllSelection()
+            CurrentCell = GetCell(hitInfo.RowIndex, Math.Max(hitInfo.ColumnIndex, FirstDisplayedScrollingColumnIndex))
+            ' Nothing is dragged from a section header.
+            _selectStartInfo = Nothing
+            Return
+        ElseIf Not cell Is Nothing Then
+            If extend AndAlso Not GetCell(startInfo) Is Nothing Then
+                topIndex = Math.Min(startInfo.RowIndex, hitInfo.RowIndex)
+                count = Math.Abs(startInfo.RowIndex - hitInfo.RowIndex) + 1
+                If Not HasSectionHeader(topIndex, count) Then
+                    SetSpannedCellSelected(Math.Min(startInfo.ColumnIndex, hitInfo.ColumnIndex), topIndex, _
+                                           Math.Abs(startInfo.ColumnIndex - hitInfo.ColumnIndex) + 1, count)
+                    CurrentCell = cell.SpannedBy
+                    Return
+                End If
+            End If
+            Dim owner As GridCell = cell.SpannedBy
+            SetSpannedCellSelected(owner.ColumnIndex, owner.RowIndex, owner.CellSpan, owner.RowSpan)
+            CurrentCell = owner
+            Dim tagIndex As Integer = owner.GetTagIndexUnderMouse(mousePos)
+            owner.SetSelectedTag(tagIndex)
+            ' The tag a drag from here moves, by the identifier the cell shows for it.
+            If tagIndex >= 0 Then
+                _draggedGenTagName = owner.FormattedValueArray()(tagIndex)
+            End If
+        ElseIf Not GetRowHeaderCell(hitInfo) Is Nothing Then
+            If extend AndAlso Not GetRowHeaderCell(startInfo) Is Nothing Then
+                topIndex = Math.Min(startInfo.RowIndex, hitInfo.RowIndex)
+                count = Math.Abs(startInfo.RowIndex - hitInfo.RowIndex) + 1
+                If Not HasSectionHeader(topIndex, count) Then
+                    SetRowSelected(topIndex, count)
+                    Return
+                End If
+            End If
+            SetRowSelected(hitInfo.RowIndex, 1)
+        ElseIf Not GetColumnHeaderCell(hitInfo) Is Nothing Then
+            If extend AndAlso Not GetColumnHeaderCell(startInfo) Is Nothing Then
+                SetColumnSelected(Math.Min(startInfo.ColumnIndex, hitInfo.ColumnIndex), Math.Abs(startInfo.ColumnIndex - hitInfo.ColumnIndex) + 1)
+                Return
+            End If
+            SetColumnSelected(hitInfo.ColumnIndex, 1)
+        Else
+            Return
+        End If
+        _selectStartInfo = hitInfo
+    End Sub
+
     Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
         MyBase.OnMouseMove(e)
         Dim hitInfo As HitTestInfo = HitTest(e.X, e.Y)
@@ -298,6 +462,8 @@ Partial Public Class Grid
         ' A left-button move with Shift up starts a drag. Shift is left to extend the
         ' selection instead.
         If (e.Button And MouseButtons.Left) = MouseButtons.Left AndAlso Not IsShiftKeyDown() Then
+            ' Moving with the button down keeps a selection pressed on for its drag.
+            _collapseSelectionOnMouseUp = False
             Dim hitCell As GridCell = GetCell(hitInfo)
             ' A start point inside a cell drags the selected cells, but never a section
             ' header. A start point on a row header or column header, where only one index is

@@ -418,7 +418,9 @@ Public Class GridCell
 
         rowHeight = contentRect.Height \ tags.Length
         offsetRelative = mousePos.Y - (cellRect.Top + contentRect.Top)
-        offsetAbsolute = mousePos.X - (cellRect.Left + contentRect.Left)
+        ' Measured from where Paint draws the text: Mono's ContentBounds starts at the cell's left
+        ' edge, not inside the padding.
+        offsetAbsolute = mousePos.X - (cellRect.Left + Style.Padding.Left + 1)
 
         If offsetRelative >= 0 AndAlso offsetRelative < contentRect.Height AndAlso offsetAbsolute < contentRect.Width Then
             tagRow = offsetRelative \ (rowHeight)
