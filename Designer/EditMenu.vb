@@ -3,7 +3,8 @@ Imports GalvaVik.Designer.CustomDataGrid
 
 ''' <summary>
 ''' The program's Edit menu on the grid: cut, copy, paste and delete, enabled as the editor
-''' answers, and the page directive, which none of the grid's context menus offers.
+''' answers, and the page directive; and its Layout menu with the table attributes. None of the
+''' grid's context menus offers those two.
 ''' </summary>
 Public Class EditMenu
     Inherits MenuStrip
@@ -24,6 +25,7 @@ Public Class EditMenu
                                              delete.Enabled = editor.CanDelete()
                                          End Sub
         Items.Add(edit)
+        Items.Add(New ToolStripMenuItem("&Layout", Nothing, New ToolStripMenuItem("&Table Attributes...", Nothing, AddressOf grid.tableAttributesMI_Click)))
     End Sub
 
 End Class

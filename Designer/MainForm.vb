@@ -41,8 +41,6 @@ Public Class MainForm
         Controls.Add(editor)
         Controls.Add(_toolbox)
         Controls.Add(New EditMenu(editor))
-        ' The grid's menus offer no table attributes; the program's menu does.
-        Controls.OfType(Of EditMenu)().First().Items.Add(New ToolStripMenuItem("&Layout", Nothing, New ToolStripMenuItem("&Table Attributes...", Nothing, AddressOf editor.CurrentGrid.tableAttributesMI_Click)))
         LoadWindowSettings()
     End Sub
 
