@@ -58,6 +58,13 @@ Public Class ProgramTests
             Dim grid As Grid = EditorOf(form).CurrentGrid
             Assert.Equal("Field1Label", grid.GetCell(1, 0).GetFormattedValueString())
             Assert.Equal("Totals", DirectCast(grid.Rows(4), GridRow).SectionHeaderText)
+            ' The window's size is stored on close and taken by the next start.
+            form.Size = New Drawing.Size(900, 640)
+            form.Close()
+            Assert.Equal("900", DesignerSettings.Current.WindowWidth)
+        End Using
+        Using form As MainForm = StartOn()
+            Assert.Equal(640, form.Height)
         End Using
     End Sub
 
