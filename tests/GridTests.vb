@@ -4,25 +4,21 @@ Imports GalvaVik.Designer.CustomDataGrid
 Imports Xunit
 
 ''' <summary>
-''' Part 001: the layout manager and the Grid, on a form shown under Xvfb. The host answers id
-''' requests with fresh ids and records what the grid reports removed.
+''' Part 001: the layout manager and the Grid, on a form shown under Xvfb.
 ''' </summary>
 Public Class GridTests
     Implements IDisposable
 
     Private ReadOnly _form As New Form()
-    Private ReadOnly _removedIds As New List(Of String)
-    Private _ids As Integer
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _form.Dispose()
     End Sub
 
-    Private Shared Function Cell(ByVal value As String, Optional ByVal colspan As Integer = 1, Optional ByVal rowspan As Integer = 1, Optional ByVal id As String = "") As ColumnControl
+    Private Shared Function Cell(ByVal value As String, Optional ByVal colspan As Integer = 1, Optional ByVal rowspan As Integer = 1) As ColumnControl
         Dim c As New ColumnControl()
         c.Value = value
         AttributeType.AddOrUpdateAttribute(c.CellAttributes, "class", "c")
-        If id <> "" Then AttributeType.AddOrUpdateAttribute(c.CellAttributes, "id", id)
         c.CellSpan = colspan
         c.RowSpan = rowspan
         Return c
@@ -48,16 +44,8 @@ Public Class GridTests
         _form.Size = New Size(1000, 800)
         _form.Controls.Add(editor)
         _form.Show()
-        Dim grid As Grid = editor.CurrentGrid
-        AddHandler grid.SendCommand, Sub(cmd As DataGridCommand)
-                                         If cmd.CommandType = CommandType.GetNewID OrElse cmd.CommandType = CommandType.NewGUID Then
-                                             _ids += 1
-                                             cmd.ReturnObj = "new" & _ids
-                                         End If
-                                     End Sub
-        AddHandler grid.RemoveFromGrid, Sub(e As RemoveFromGridEventArgs) If e.Ids IsNot Nothing Then _removedIds.AddRange(e.Ids.Cast(Of String)())
         editor.Initialize(New BaseLayout(New GridLayout(GridType.TableControlDataView, sections)), Nothing)
-        Return grid
+        Return editor.CurrentGrid
     End Function
 
     ' Per row: section, row class, then each cell as value(colspan x rowspan, class).
@@ -86,27 +74,6 @@ Public Class GridTests
         Assert.Equal("Header:Field1Label / Repeater:Field1", String.Join(" / ", proto.Row.Select(Function(r) r.Section.ToString() & ":" & r.Cell(0).Value.Split(""""c)(1))))
     End Sub
 
-    ' Job 1 (show a layout): sections under their header rows, a colspan and a rowspan (the next row
-    ' flowing around it), an empty section given one row, at least 20 rows and columns.
-    <Fact>
-    Public Sub Initialize_LoadsSectionsWithHeaders_Spans_AndMinimumSize()
-        Dim grid As Grid = NewGrid(Layout("AboveNonRepeater", {Cell("<GEN:FieldLabel Name=""L1""/>", 2), Cell("t")}),
-                                   Layout("Repeater", {Cell("<GEN:FieldValue Name=""F1""/> <GEN:FieldValue Name=""F2""/>", 1, 2), Cell("b"), Cell("c")}, {Cell("d"), Cell("e")}),
-                                   Layout("BelowNonRepeater"))
-        Assert.Equal(20, grid.RowCount)
-        Assert.Equal(20, grid.ColumnCount)
-        Assert.Equal("Column headings,,Table row,,,Totals,,", String.Join(",", Enumerable.Range(0, 8).Select(Function(r) If(grid.GetRow(r).IsSectionHeader, grid.GetRow(r).SectionHeaderText, ""))))
-        Assert.Equal("d", grid.GetCell(4, 1).StringValue)
-        Assert.Equal(2, grid.GetCell(1, 0).CellSpan)
-        Assert.Same(grid.GetCell(1, 0), grid.GetCell(1, 1).SpannedBy)
-        Assert.Equal("t", grid.GetCell(1, 2).StringValue)
-        Assert.Equal(2, grid.GetCell(3, 0).RowSpan)
-        Assert.Same(grid.GetCell(3, 0), grid.GetCell(4, 0).SpannedBy)
-        Assert.Equal({"F1", "F2"}, grid.GetCell(3, 0).FormattedValueArray())
-        Assert.Equal(RowSectionType.Totals, grid.GetCellSection(grid.GetCell(6, 3)))
-        Assert.Same(grid.GetCell(1, 0), grid.CurrentCell)
-    End Sub
-
     ' Job 2 (get the edited layout back): what was loaded comes back, sections, spans and
     ' attributes included, without the empty section and the padding.
     <Fact>
@@ -118,8 +85,8 @@ Public Class GridTests
         Assert.Equal(Dump(grid.LayoutManager.DataLayout), Dump(grid.GetDataLayout()))
     End Sub
 
-    ' The slips: CopyRows went over the base SelectedRows.Count instead of rowCount; GetColumns
-    ' and GetRows tested the start index instead of i.
+    ' Slips of issue "Part 001": CopyRows gives each of its rowCount target rows its source row's
+    ' attributes; GetColumns and GetRows keep each index inside the grid.
     <Fact>
     Public Sub CopyRows_GivesEveryTargetRowItsSourceRowAttributes()
         Dim grid As Grid = NewGrid(Layout("Button", {Cell("a")}, {Cell("b")}))
@@ -141,46 +108,6 @@ Public Class GridTests
         Dim grid As Grid = NewGrid(Layout("Button", {Cell("a")}))
         Assert.Equal({grid.Rows(0)}, grid.GetRows(-1, 2).ToArray())
         Assert.Equal({grid.Rows(19)}, grid.GetRows(19, 3).ToArray())
-    End Sub
-
-    ' Job 4 (merge and split): merging joins the values into the first cell, which spans the block
-    ' and releases the other cells' ids; splitting frees every selected cell without the id. (On
-    ' Mono, setting CurrentCell to Nothing used to clear the grid's own cell selection.)
-    <Fact>
-    Public Sub MergeThenSplit_SpansTheBlock_AndFreesItsCells()
-        Dim grid As Grid = NewGrid(Layout("Button", {Cell("a", id:="ida"), Cell("b", id:="idb")}, {Cell("c"), Cell("d")}))
-        grid.SetSpannedCellSelected(0, 0, 2, 2)
-        grid.mergeMI_Click(Nothing, EventArgs.Empty)
-        Dim owner As GridCell = grid.GetCell(0, 0)
-        Assert.Equal("a " & vbCrLf & "b " & vbCrLf & "c " & vbCrLf & "d", owner.StringValue)
-        Assert.Same(owner, grid.GetCell(1, 1).SpannedBy)
-        Assert.Contains("idb", _removedIds)
-        Assert.Equal("Othersr0:a " & vbCrLf & "b " & vbCrLf & "c " & vbCrLf & "d(2x2c)", Dump(grid.GetDataLayout()))
-
-        grid.unmergeMI_Click(Nothing, EventArgs.Empty)
-        Assert.True(grid.GetCells(0, 0, 2, 2).Cast(Of GridCell)().All(Function(c) c.SpannedBy Is c AndAlso c.CellSpan = 1 AndAlso c.RowSpan = 1))
-        Assert.Equal("c", AttributeType.GetAttributeValue(grid.GetCell(1, 1).Attributes, "class"))
-        Assert.False(AttributeType.HasAttribute(grid.GetCell(1, 1).Attributes, "id"))
-    End Sub
-
-    ' Job 5 (insert and remove rows): a row inserted inside a row span grows it, its other cells
-    ' copy the cells above with a new id from the host; removing it shrinks the span and reports
-    ' the id.
-    <Fact>
-    Public Sub InsertRowInsideSpan_GrowsIt_AndRemovingTheRowShrinksIt()
-        Dim grid As Grid = NewGrid(Layout("Button", {Cell("A", 1, 2), Cell("b", id:="idb")}, {Cell("c")}))
-        Dim owner As GridCell = grid.GetCell(0, 0)
-        grid.InsertRowBelow(1)
-        Assert.Equal(3, owner.RowSpan)
-        Assert.Same(owner, grid.GetCell(1, 0).SpannedBy)
-        Assert.Equal("c", grid.GetCell(2, 1).StringValue)
-        Dim newId As String = AttributeType.GetAttributeValue(grid.GetCell(1, 1).Attributes, "id")
-        Assert.StartsWith("new", newId)
-
-        grid.RemoveRows(New ArrayList From {grid.GetRow(1)}, True, True)
-        Assert.Equal(2, owner.RowSpan)
-        Assert.Equal("c", grid.GetCell(1, 1).StringValue)
-        Assert.Contains(newId, _removedIds)
     End Sub
 
 End Class

@@ -72,9 +72,9 @@ Public Class CellEditor
     End Function
 
     ''' <summary>
-    ''' Writes the edited markup into the cell. When the edit removes or adds gen: or asp: tags,
-    ''' GenTagChangingOnQuickEditor tells which before the cell changes; LayoutChanged follows
-    ''' with the new layout.
+    ''' Writes the edited markup into the cell. When the edit removes or adds identified gen: or
+    ''' asp: tags, GenTagChangingOnQuickEditor is raised before the cell changes; LayoutChanged
+    ''' follows with the new layout.
     ''' </summary>
     Public Sub CommitChanges()
         If Not HasChanges() Then Return
@@ -82,12 +82,8 @@ Public Class CellEditor
 
         Dim newParser As New ASPXParser()
         newParser.Parse(newText)
-        Dim oldTags As ArrayList = _cell.GetGenAndASPXTagsInAllDomLevel()
-        Dim newTags As ArrayList = newParser.GenAndAspInAllDomLevel
-        Dim removedTags As ArrayList = TagsMissingFrom(oldTags, newTags)
-        Dim addedTags As ArrayList = TagsMissingFrom(newTags, oldTags)
-        If removedTags.Count > 0 OrElse addedTags.Count > 0 Then
-            RaiseEvent GenTagChangingOnQuickEditor(New ChangeOnQEEventArgs(removedTags, addedTags))
+        If Not Identifiers(_cell.GetGenAndASPXTagsInAllDomLevel()).SetEquals(Identifiers(newParser.GenAndAspInAllDomLevel)) Then
+            RaiseEvent GenTagChangingOnQuickEditor(New ChangeOnQEEventArgs())
         End If
 
         _cell.StringValue = newText
@@ -97,17 +93,13 @@ Public Class CellEditor
         _grid.RaiseCurrentTagChangedIfNecessary(False)
     End Sub
 
-    ''' <summary>The identified tags of tags whose identifier no tag of others has.</summary>
-    Private Shared Function TagsMissingFrom(ByVal tags As ArrayList, ByVal others As ArrayList) As ArrayList
+    ''' <summary>The identifiers of the identified tags among tags.</summary>
+    Private Shared Function Identifiers(ByVal tags As ArrayList) As HashSet(Of String)
         Dim ids As New HashSet(Of String)
-        For Each t As Tag In others
-            ids.Add(t.Identifier)
-        Next
-        Dim missing As New ArrayList
         For Each t As Tag In tags
-            If t.HasIdentifier AndAlso Not ids.Contains(t.Identifier) Then missing.Add(t)
+            If t.HasIdentifier Then ids.Add(t.Identifier)
         Next
-        Return missing
+        Return ids
     End Function
 
     Private Sub _editor_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _editor.TextChanged

@@ -3,11 +3,9 @@ Imports System.Windows.Forms
 
 Namespace Global.Crownwood.DotNetMagic.Controls
 
-    ''' <summary>How the tabs are drawn: as document tabs, form tabs or box buttons.</summary>
+    ''' <summary>How the tabs are drawn: as document tabs.</summary>
     Public Enum VisualAppearance
         MultiDocument
-        MultiForm
-        MultiBox
     End Enum
 
     Public Delegate Sub SelectionChangedHandler(ByVal sender As TabControl, ByVal oldPage As TabPage, ByVal newPage As TabPage)
@@ -19,13 +17,13 @@ Namespace Global.Crownwood.DotNetMagic.Controls
     Public Class TabControl
         Inherits System.Windows.Forms.TabControl
 
-        Private _appearance As VisualAppearance = VisualAppearance.MultiDocument
-        Private _style As Common.VisualStyle
         Private _lastPage As TabPage
         Private _images As ImageList
         ' The pages' own Image objects, in the order of _images.
         Private ReadOnly _shownImages As New List(Of System.Drawing.Image)
 
+        Public Shadows Appearance As VisualAppearance
+        Public Style As Common.VisualStyle
         Public OfficeDockSides As Boolean
         Public ShowClose As Boolean
         Public ShowDropSelect As Boolean
@@ -33,29 +31,6 @@ Namespace Global.Crownwood.DotNetMagic.Controls
 
         ''' <summary>Raised when another page is selected. oldPage is Nothing when the page left is no longer in the control.</summary>
         Public Event SelectionChanged As SelectionChangedHandler
-
-        Public Shadows Property Appearance() As VisualAppearance
-            Get
-                Return _appearance
-            End Get
-            Set(ByVal value As VisualAppearance)
-                _appearance = value
-                If value = VisualAppearance.MultiBox Then
-                    MyBase.Appearance = TabAppearance.Buttons
-                Else
-                    MyBase.Appearance = TabAppearance.Normal
-                End If
-            End Set
-        End Property
-
-        Public Property Style() As Common.VisualStyle
-            Get
-                Return _style
-            End Get
-            Set(ByVal value As Common.VisualStyle)
-                _style = value
-            End Set
-        End Property
 
         ''' <summary>Shows each page's ToolTip when the mouse rests on its tab.</summary>
         Public Property TextTips() As Boolean

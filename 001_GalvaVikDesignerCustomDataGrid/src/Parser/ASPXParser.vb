@@ -16,10 +16,6 @@ Namespace Global.GalvaVik.Parser
             _root = New Document(s, Me)
         End Sub
 
-        Friend Sub SetRoot(ByVal root As Document)
-            _root = root
-        End Sub
-
         Public Function GetRoot() As Tag
             Return _root
         End Function

@@ -1,8 +1,7 @@
 Namespace Global.GalvaVik.Parser
 
     ''' <summary>
-    ''' The root of a parsed markup tree. Its children are the top-level nodes of the markup, and
-    ''' creating one makes it the tree of the given parser.
+    ''' The root of a parsed markup tree. Its children are the top-level nodes of the markup.
     ''' </summary>
     Public Class Document
         Inherits Tag
@@ -11,7 +10,6 @@ Namespace Global.GalvaVik.Parser
 
         Public Sub New(ByVal html As String, ByVal parser As ASPXParser)
             MyBase.New(NodeKind.Document, "#document", "", Nothing, parser)
-            If parser IsNot Nothing Then parser.SetRoot(Me)
             Build(If(html, ""))
         End Sub
 

@@ -16,20 +16,12 @@ Namespace Global.GalvaVik.Parser
         End Function
 
         ''' <summary>
-        ''' Puts newTag just before existing, taking it out of the tree it came from. With existing
-        ''' Nothing it goes last.
+        ''' Puts newTag just before existing, one of these children, taking it out of the tree it
+        ''' came from.
         ''' </summary>
         Public Sub InsertBefore(ByVal existing As Tag, ByVal newTag As Tag)
-            Dim index As Integer = Items.Count
-            If existing IsNot Nothing Then
-                index = Items.IndexOf(existing)
-                If index < 0 Then Throw New ArgumentException("The tag to insert before is not a child of this tag.", "existing")
-            End If
-            If newTag.Parent IsNot Nothing Then
-                If newTag.Parent Is _owner AndAlso Items.IndexOf(newTag) < index Then index -= 1
-                newTag.Parent.ChildTags.Items.Remove(newTag)
-            End If
-            Items.Insert(index, newTag)
+            If newTag.Parent IsNot Nothing Then newTag.Parent.ChildTags.Items.Remove(newTag)
+            Items.Insert(Items.IndexOf(existing), newTag)
             newTag.Attach(_owner)
         End Sub
 
