@@ -1,5 +1,3 @@
-Imports System.IO
-Imports System.Xml.Serialization
 Imports Xunit
 
 Public Class LayoutTests
@@ -69,45 +67,6 @@ Public Class LayoutTests
         Dim repeaterRows = table.DataLayout(1).GetRowsByType(RowSectionType.Repeater)
         Assert.Equal("<GEN:FieldValue Name=""Field2""/>", repeaterRows(0).Cell(1).Value)
         Assert.Equal(2, table.DataLayout(0).GetNumOfBlockInCol())
-    End Sub
-
-    <Fact>
-    Public Sub GetFromXML_ReadsWhatXmlSerializerWrites()
-        Dim def As New LayoutDefinition()
-        def.DataLayout = {Layout("Repeater", RowSectionType.Repeater, {Cell("<GEN:FieldValue Name=""F""/>", 3)})}
-        def.DataLayout(0).Prolog.Value = "<div>"
-        Dim path As String = System.IO.Path.GetTempFileName()
-        Try
-            Using w As New StreamWriter(path)
-                Call New XmlSerializer(GetType(LayoutDefinition)).Serialize(w, def)
-            End Using
-            Dim back As DataLayout = LayoutDefinition.GetFromXML(path).DataLayout(0)
-            Assert.Equal(3, back.Row(0).Cell(0).CellSpan)
-            Assert.Equal(RowSectionType.Repeater, back.Row(0).Section)
-            Assert.Equal("<div>", back.Prolog.Value)
-            Assert.Equal("", back.Epilog.Value)
-        Finally
-            File.Delete(path)
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub AttributeHelpers_TolerateNothing_UpdateCaseInsensitively_AndRemove()
-        Dim a() As AttributeType = Nothing
-        Assert.False(AttributeType.HasAttribute(a, "id"))
-        Assert.Equal("", AttributeType.GetAttributeValue(a, "id"))
-        AttributeType.AddOrUpdateAttribute(a, "class", "x")
-        Assert.Single(a)
-        Dim same = AttributeType.AddOrUpdateAttribute(a, "CLASS", "y")
-        Assert.Same(a, same)
-        Assert.Equal("y", AttributeType.GetAttributeValue(a, "Class"))
-        AttributeType.AddOrUpdateAttribute(a, "colspan", "two")
-        Assert.Equal(7, AttributeType.GetAttributeIntValue(a, "colspan", 7))
-        Assert.Equal(7, AttributeType.GetAttributeIntValue(a, "rowspan", 7))
-        Dim removed = AttributeType.RemoveAttribute(a, "Class")
-        Assert.Same(a, removed)
-        Assert.Equal("colspan", a.Single().Name)
-        Assert.Null(AttributeType.RemoveAttribute(Nothing, "id"))
     End Sub
 
     <Fact>

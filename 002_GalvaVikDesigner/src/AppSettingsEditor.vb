@@ -12,7 +12,6 @@ Public Class AppSettingsEditor
     Public Sub New(ByVal filePath As String)
         _filePath = filePath
         _doc = New XmlDocument
-        _doc.XmlResolver = Nothing
         _doc.Load(filePath)
     End Sub
 
@@ -27,77 +26,44 @@ Public Class AppSettingsEditor
     ''' </summary>
     Default Public ReadOnly Property Item(ByVal key As String) As AppSettingsItem
         Get
-            Dim el As XmlElement = FindElement(key)
-            If el Is Nothing Then Return Nothing
-            Return New AppSettingsItem(key, el.GetAttribute("value"))
+            For Each el As XmlElement In _doc.SelectNodes("/configuration/appSettings/add")
+                If el.GetAttribute("key") = key Then
+                    Return New AppSettingsItem(el)
+                End If
+            Next
+            Return Nothing
         End Get
     End Property
 
     Public Sub Remove(ByVal item As AppSettingsItem)
-        Dim el As XmlElement = FindElement(item.Key)
-        If Not el Is Nothing Then
-            el.ParentNode.RemoveChild(el)
-        End If
+        item.Element.ParentNode.RemoveChild(item.Element)
     End Sub
 
     Public Sub Add(ByVal key As String, ByVal value As String)
         Dim el As XmlElement = _doc.CreateElement("add")
         el.SetAttribute("key", key)
         el.SetAttribute("value", value)
-        AppSettingsNode(True).AppendChild(el)
+        _doc.SelectSingleNode("/configuration/appSettings").AppendChild(el)
     End Sub
 
     Public Sub Save()
         SharedUtils.WriteXmlFile(_filePath, _doc)
     End Sub
-
-    Private Function AppSettingsNode(ByVal create As Boolean) As XmlElement
-        Dim node As XmlElement = CType(_doc.SelectSingleNode("/configuration/appSettings"), XmlElement)
-        If node Is Nothing AndAlso create Then
-            Dim root As XmlElement = _doc.DocumentElement
-            If root Is Nothing Then
-                root = _doc.CreateElement("configuration")
-                _doc.AppendChild(root)
-            End If
-            node = _doc.CreateElement("appSettings")
-            root.AppendChild(node)
-        End If
-        Return node
-    End Function
-
-    Private Function FindElement(ByVal key As String) As XmlElement
-        Dim node As XmlElement = AppSettingsNode(False)
-        If node Is Nothing Then Return Nothing
-        For Each el As XmlNode In node.ChildNodes
-            If el.NodeType = XmlNodeType.Element AndAlso el.Name = "add" AndAlso CType(el, XmlElement).GetAttribute("key") = key Then
-                Return CType(el, XmlElement)
-            End If
-        Next
-        Return Nothing
-    End Function
 End Class
 
 ''' <summary>
-''' One appSettings entry as read from the file.
+''' One appSettings entry of the editor's document.
 ''' </summary>
 Public Class AppSettingsItem
-    Private ReadOnly _key As String
-    Private ReadOnly _value As String
+    Friend ReadOnly Element As XmlElement
 
-    Friend Sub New(ByVal key As String, ByVal value As String)
-        _key = key
-        _value = value
+    Friend Sub New(ByVal element As XmlElement)
+        Me.Element = element
     End Sub
-
-    Friend ReadOnly Property Key() As String
-        Get
-            Return _key
-        End Get
-    End Property
 
     Public ReadOnly Property Value() As String
         Get
-            Return _value
+            Return Element.GetAttribute("value")
         End Get
     End Property
 End Class

@@ -517,9 +517,9 @@ Public Class DesignerSettings
                 _SaveRecord = GetBooleanSetting(ConfigurationKey.SaveButton, _SaveRecord)
                 _EditRefreshRecord = GetBooleanSetting(ConfigurationKey.EditRefreshRecord, _EditRefreshRecord)
                 _EditResetFilters = GetBooleanSetting(ConfigurationKey.EditPanelResetFilters, _EditResetFilters)
-                _EditRecordRowShow = GetBooleanSetting(ConfigurationKey.EditRecordRowShow, _EditRecordRowShow)
-                _EditRecordRowEdit = GetBooleanSetting(ConfigurationKey.EditRecordRowEdit, _EditRecordRowEdit)
-                _EditRecordRowDelete = GetBooleanSetting(ConfigurationKey.EditRecordRowDelete, _EditRecordRowDelete)
+                _EditRecordRowShow = GetBooleanSetting(ConfigurationKey.EditRecordRowShow, _ShowRecordRowShow)
+                _EditRecordRowEdit = GetBooleanSetting(ConfigurationKey.EditRecordRowEdit, _ShowRecordRowEdit)
+                _EditRecordRowDelete = GetBooleanSetting(ConfigurationKey.EditRecordRowDelete, _ShowRecordRowDelete)
 
                 'Show Record
                 _ShowTablePanelStyle = GetSetting(ConfigurationKey.ShowTablePanelStyle)

@@ -69,8 +69,7 @@ Public Class PropertySpec
             Return _value
         End Get
         Set(ByVal value As Object)
-            If Not IsNothing(value) AndAlso Not TypeOf value Is String AndAlso Not TypeOf value Is PropertyTable _
-                AndAlso (IsNothing(_typeName) OrElse _typeName = "" OrElse String.Equals(_typeName, "System.String", StringComparison.OrdinalIgnoreCase)) Then
+            If Not IsNothing(value) AndAlso (_typeName = "" OrElse String.Equals(_typeName, "System.String", StringComparison.OrdinalIgnoreCase)) Then
                 value = Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture)
             End If
             _value = value

@@ -1,8 +1,6 @@
-Imports System.Web
-
 ''' <summary>
-''' Per-session named values, the sibling of ApplicationState: the web session when there is one,
-''' otherwise one in-memory store for the desktop process.
+''' Per-session named values, the sibling of ApplicationState: the desktop program is one session,
+''' so the values are kept in memory.
 ''' </summary>
 Public NotInheritable Class SessionState
 
@@ -13,21 +11,10 @@ Public NotInheritable Class SessionState
 
     Public Shared Property Item(ByVal key As String) As Object
         Get
-            If Not IsNothing(HttpContext.Current) AndAlso Not IsNothing(HttpContext.Current.Session) Then
-                Return HttpContext.Current.Session.Item(key)
-            End If
-            SyncLock _collection
-                Return _collection.Item(key)
-            End SyncLock
+            Return _collection.Item(key)
         End Get
         Set(ByVal value As Object)
-            If Not IsNothing(HttpContext.Current) AndAlso Not IsNothing(HttpContext.Current.Session) Then
-                HttpContext.Current.Session.Item(key) = value
-                Return
-            End If
-            SyncLock _collection
-                _collection.Item(key) = value
-            End SyncLock
+            _collection.Item(key) = value
         End Set
     End Property
 

@@ -12,16 +12,11 @@ Public Class ComponentDefinitionRoutines
     End Sub
 
     ''' <summary>
-    ''' The name of a ComponentType member, in any letter case. Any other text throws
+    ''' The name of a ComponentType member, in any letter case. An unknown name throws
     ''' ArgumentException.
     ''' </summary>
     Public Shared Function ConvertToComponentType(ByVal type As String) As Generated.ComponentType
-        For Each name As String In System.Enum.GetNames(GetType(Generated.ComponentType))
-            If String.Equals(name, type, StringComparison.OrdinalIgnoreCase) Then
-                Return CType(System.Enum.Parse(GetType(Generated.ComponentType), name), Generated.ComponentType)
-            End If
-        Next
-        Throw New ArgumentException("Component type " & type & " is not supported")
+        Return CType(System.Enum.Parse(GetType(Generated.ComponentType), type, True), Generated.ComponentType)
     End Function
 
     ''' <summary>
@@ -29,7 +24,7 @@ Public Class ComponentDefinitionRoutines
     ''' Nothing, so no EventBindings element is written.
     ''' </summary>
     Public Shared Function ConvertToXmlEventBindings(ByVal eventBindings As ArrayList) As Generated.EventBindingType()
-        If eventBindings Is Nothing OrElse eventBindings.Count = 0 Then Return Nothing
+        If eventBindings.Count = 0 Then Return Nothing
         Dim result(eventBindings.Count - 1) As Generated.EventBindingType
         For index As Integer = 0 To eventBindings.Count - 1
             Dim pair As ComponentDefinitionTypes.ProducerConsumerPair = CType(eventBindings(index), ComponentDefinitionTypes.ProducerConsumerPair)
@@ -81,10 +76,7 @@ Public Class ComponentDefinitionRoutines
                 Dim xmlValue As New Generated.PassThroughAttributeType()
                 xmlValue.Name = entry.Key.ToString()
                 xmlValue.Value = value.Value
-                If value.Type IsNot Nothing AndAlso value.Type <> "" Then
-                    If Not System.Enum.IsDefined(GetType(Generated.PassThroughValueType), value.Type) Then
-                        Throw New ArgumentException("Passthrough type " & value.Type & " of " & xmlValue.Name & " is not supported")
-                    End If
+                If value.Type <> "" Then
                     xmlValue.Type = CType(System.Enum.Parse(GetType(Generated.PassThroughValueType), value.Type), Generated.PassThroughValueType)
                     xmlValue.TypeSpecified = True
                 End If
@@ -137,7 +129,7 @@ Public Class ComponentDefinitionRoutines
         End If
         If compositor.SpecifiedItems IsNot Nothing Then
             Dim items As New ArrayList
-            For Each item As Generated.SpecifiedItemType In compositor.SpecifiedItems
+            For Each item As Generated.NameValueType In compositor.SpecifiedItems
                 If item.Name Is Nothing Then
                     items.Add(item.Value)
                 Else
@@ -182,24 +174,20 @@ Public Class ComponentDefinitionRoutines
             attributeGroup.QueryDefinition = ConvertFromXmlQueryDefinition(compositor.QueryDefinition)
         End If
 
-        If compositor.EventBindings IsNot Nothing Then
-            attributeGroup.eventBindings = CType(ConvertFromXmlEventBindings(compositor.EventBindings), ArrayList)
-        End If
+        attributeGroup.eventBindings = CType(ConvertFromXmlEventBindings(compositor.EventBindings), ArrayList)
         attributeGroup.SubstitutionVariables = compositor.Substitutions
         Return attributeGroup
     End Function
 
     ' A text item has only a Value; a NameValuePair has both.
-    Private Shared Function ConvertToXmlSpecifiedItems(ByVal items As IList) As Generated.SpecifiedItemType()
-        Dim result(items.Count - 1) As Generated.SpecifiedItemType
+    Private Shared Function ConvertToXmlSpecifiedItems(ByVal items As IList) As Generated.NameValueType()
+        Dim result(items.Count - 1) As Generated.NameValueType
         For index As Integer = 0 To items.Count - 1
-            result(index) = New Generated.SpecifiedItemType()
             If TypeOf items(index) Is ComponentDefinitionTypes.NameValuePair Then
                 Dim pair As ComponentDefinitionTypes.NameValuePair = CType(items(index), ComponentDefinitionTypes.NameValuePair)
-                result(index).Name = pair.Name
-                result(index).Value = pair.Value
+                result(index) = NewNameValue(pair.Name, pair.Value)
             Else
-                result(index).Value = CStr(items(index))
+                result(index) = NewNameValue(Nothing, CStr(items(index)))
             End If
         Next
         Return result

@@ -32,9 +32,8 @@ Namespace Microsoft.Practices.EnterpriseLibrary.Caching
         ''' </summary>
         Public ReadOnly Property HasExpired() As Boolean
             Get
-                If _expirations Is Nothing Then Return False
                 For Each e As ICacheItemExpiration In _expirations
-                    If e IsNot Nothing AndAlso e.HasExpired() Then Return True
+                    If e.HasExpired() Then Return True
                 Next
                 Return False
             End Get
@@ -51,11 +50,9 @@ Namespace Microsoft.Practices.EnterpriseLibrary.Caching
         ''' Nothing when the key is absent. An expired item is still returned.
         ''' </summary>
         Public Function GetItem(ByVal key As String) As CacheItem
-            SyncLock _items
-                Dim item As CacheItem = Nothing
-                _items.TryGetValue(key, item)
-                Return item
-            End SyncLock
+            Dim item As CacheItem = Nothing
+            _items.TryGetValue(key, item)
+            Return item
         End Function
 
         Public Sub Add(ByVal key As String, ByVal value As Object)
@@ -67,15 +64,11 @@ Namespace Microsoft.Practices.EnterpriseLibrary.Caching
         ''' </summary>
         Public Sub Add(ByVal key As String, ByVal value As Object, ByVal scavengingPriority As CacheItemPriority, _
                        ByVal refreshAction As Object, ByVal ParamArray expirations As ICacheItemExpiration())
-            SyncLock _items
-                _items(key) = New CacheItem(value, expirations)
-            End SyncLock
+            _items(key) = New CacheItem(value, expirations)
         End Sub
 
         Public Sub Remove(ByVal key As String)
-            SyncLock _items
-                _items.Remove(key)
-            End SyncLock
+            _items.Remove(key)
         End Sub
     End Class
 
@@ -108,7 +101,7 @@ Namespace Microsoft.Practices.EnterpriseLibrary.Caching.Expirations
         Private ReadOnly _lastWrite As DateTime
 
         Public Sub New(ByVal fullFileName As String)
-            _fileName = System.IO.Path.GetFullPath(fullFileName)
+            _fileName = fullFileName
             _lastWrite = System.IO.File.GetLastWriteTimeUtc(_fileName)
         End Sub
 

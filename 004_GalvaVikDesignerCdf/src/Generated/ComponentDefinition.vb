@@ -65,8 +65,7 @@ Public Class ComponentDefinition
         If text Is Nothing Then Return Nothing
         Dim doc As New XmlDocument
         Dim result As XmlElement = doc.CreateElement(name, "http://www.galvavik.com/designer")
-        If text.StartsWith(CdataStart, StringComparison.Ordinal) AndAlso text.EndsWith(CdataEnd, StringComparison.Ordinal) _
-           AndAlso text.Length >= CdataStart.Length + CdataEnd.Length Then
+        If text.StartsWith(CdataStart, StringComparison.Ordinal) AndAlso text.EndsWith(CdataEnd, StringComparison.Ordinal) Then
             result.AppendChild(doc.CreateCDataSection(text.Substring(CdataStart.Length, text.Length - CdataStart.Length - CdataEnd.Length)))
         ElseIf text <> "" Then
             result.AppendChild(doc.CreateTextNode(text))

@@ -18,7 +18,7 @@ Public Class ContainedComponentType
 
     '''<remarks/>
     <System.Xml.Serialization.XmlArrayItemAttribute("Item", IsNullable:=False)> _
-    Public Property SpecifiedItems() As SpecifiedItemType()
+    Public Property SpecifiedItems() As NameValueType()
 
     '''<remarks/>
     <System.Xml.Serialization.XmlArrayItemAttribute("PassThroughValue", IsNullable:=False)> _
