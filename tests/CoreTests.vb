@@ -14,14 +14,22 @@ Public Class CoreTests
 
     Private ReadOnly _tmp As String = Path.Combine(Path.GetTempPath(), "gvcore-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly _saved As New Dictionary(Of String, Byte())
+    Private ReadOnly _config As String = SharedUtils.GetDesignerPath("", "Designer.config")
 
     Public Sub New()
         Directory.CreateDirectory(_tmp)
-        Keep(SharedUtils.GetDesignerPath("", "Designer.config"))
+        Keep(_config)
         Keep(SharedUtils.GetDesignThemesPath("Kilimanjaro", "Defaults.xml"))
-        File.Delete(SharedUtils.GetDesignerPath("", "Designer.config"))
-        DesignerSettings.ReInitialize(Nothing)
+        ClearSettings()
         AppInfoSettings.Reset()
+    End Sub
+
+    ' While Designer.config is missing, DesignerSettings keeps the editor of the last file it read,
+    ' so an empty file is read before it is deleted.
+    Private Sub ClearSettings()
+        File.WriteAllText(_config, "<?xml version=""1.0"" encoding=""utf-8""?><configuration><appSettings></appSettings></configuration>")
+        DesignerSettings.ReInitialize(Nothing)
+        File.Delete(_config)
     End Sub
 
     Private Sub Keep(ByVal p As String)
@@ -32,7 +40,7 @@ Public Class CoreTests
         For Each kv As KeyValuePair(Of String, Byte()) In _saved
             If kv.Value Is Nothing Then File.Delete(kv.Key) Else File.WriteAllBytes(kv.Key, kv.Value)
         Next
-        DesignerSettings.ReInitialize(Nothing)
+        If _saved(_config) Is Nothing Then ClearSettings() Else DesignerSettings.ReInitialize(Nothing)
         ThemeSettings.ReInitialize("Kilimanjaro")
         Directory.Delete(_tmp, True)
     End Sub
@@ -54,6 +62,7 @@ Public Class CoreTests
         Dim a As String = NewDir("AppA"), b As String = NewDir("AppB")
         ds.LastOpenApplication = a
         ds.LastOpenApplication = b
+        ds.PageFooter = False
         DesignerSettings.ReInitialize(Nothing)
 
         ds = DesignerSettings.Current
@@ -62,6 +71,7 @@ Public Class CoreTests
         Assert.Equal(b, ds.RecentApplication1)
         Assert.Equal(a, ds.RecentApplication2)
         Assert.Equal("", ds.RecentApplication3)
+        Assert.False(ds.PageFooter)
     End Sub
 
     ' Slips: EditRecordRow* were reloaded from the ShowRecordRow* keys; the two PanelHeading setters kept True.
@@ -108,6 +118,10 @@ Public Class CoreTests
         Assert.Equal("Menu Panels\Vertical Menu.html", ts.Menu("Kilimanjaro"))
         Assert.Equal("Vertical", ts.MenuOrientation)
         Assert.Null(ThemeSettings.GetThemeValue("NoSuchKey", "Kilimanjaro"))
+        Dim defaults As String = SharedUtils.GetDesignThemesPath("Kilimanjaro", "Defaults.xml")
+        File.WriteAllLines(defaults, File.ReadAllLines(defaults).Where(Function(l) Not l.Contains("""EditTable""")))
+        ThemeSettings.ReInitialize("Kilimanjaro")
+        Assert.Equal("Table Panels\Table Panel.html", ts.EditTable("Kilimanjaro"))
     End Sub
 
     ' Job 4: AppInfo.xml of an application folder: create, typed values, set, copy, remove, save, reload.
@@ -158,6 +172,7 @@ Public Class CoreTests
         Assert.Equal(Path.Combine(root, "Designer", "DesignerUI", "Images", "Tool", "x.gif"), SharedUtils.GetDesignerImages("Tool", "x.gif"))
         SessionState.Item("AppDirectory") = _tmp
         Assert.Equal(Path.Combine(_tmp, "Bin", "a.dll"), SharedUtils.GetApplicationPath("\Bin", "a.dll"))
+        Assert.Equal(Path.Combine(_tmp, "App_Themes", "Kilimanjaro"), SharedUtils.GetApplicationCurrentStyleDirectory("Kilimanjaro"))
 
         Dim f As String = Path.Combine(_tmp, "sub", "a.xml")
         SharedUtils.WriteTextFile(f, "<a>1</a>")
@@ -209,6 +224,7 @@ Public Class CoreTests
         ApplicationState.Item("gv-core") = 1
         ApplicationState.Item("gv-core") = 2
         Assert.Equal(2, ApplicationState.Item("gv-core"))
+        Assert.Equal(2, ApplicationState.Item(ApplicationState.Instance.Count - 1))
         ApplicationState.Remove("gv-core")
         Assert.Null(ApplicationState.Item("gv-core"))
     End Sub

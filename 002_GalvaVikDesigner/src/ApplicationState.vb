@@ -58,7 +58,7 @@ Public Class ApplicationState
 			If _useHttpContext Then
 				Return HttpContext.Current.Application.Item(index)
 			Else
-				Return CType(_collection, ManagementNamedValueCollection).Item(index)
+				Return CType(_collection, ManagementNamedValueCollection).Item(_collection.Keys(index))
 			End If
 		End Get
     End Property

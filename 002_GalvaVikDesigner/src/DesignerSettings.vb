@@ -2923,6 +2923,7 @@ Public Class DesignerSettings
         End Get
         Set(ByVal value As Boolean)
             _pageFooter = value
+            UpdateSetting(ConfigurationKey.PageFooter, value.ToString)
         End Set
     End Property
     Private _pageHeader As Boolean = True
@@ -2932,6 +2933,7 @@ Public Class DesignerSettings
         End Get
         Set(ByVal value As Boolean)
             _pageHeader = value
+            UpdateSetting(ConfigurationKey.PageHeader, value.ToString)
         End Set
     End Property
 
@@ -2962,6 +2964,7 @@ Public Class DesignerSettings
         End Get
         Set(ByVal value As Boolean)
             _MenuControl = value
+            UpdateSetting(ConfigurationKey.MenuControl, value.ToString)
         End Set
     End Property
     Private _EditSelectRecord As Boolean = True
@@ -2971,6 +2974,7 @@ Public Class DesignerSettings
         End Get
         Set(ByVal value As Boolean)
             _EditSelectRecord = value
+            UpdateSetting(ConfigurationKey.EditSelectRecord, value.ToString)
         End Set
     End Property
 
@@ -2981,6 +2985,7 @@ Public Class DesignerSettings
         End Get
         Set(ByVal value As Boolean)
             _ShowSearchPage = value
+            UpdateSetting(ConfigurationKey.ShowSearchPage, value.ToString)
         End Set
     End Property
     Private _EditSearchPage As Boolean = True
@@ -2990,6 +2995,7 @@ Public Class DesignerSettings
         End Get
         Set(ByVal value As Boolean)
             _EditSearchPage = value
+            UpdateSetting(ConfigurationKey.EditSearchPage, value.ToString)
         End Set
     End Property
 

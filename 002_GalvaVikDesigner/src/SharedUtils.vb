@@ -353,10 +353,10 @@ Public Module SharedUtils
         Return ""
     End Function
     Public Function GetApplicationCurrentStyleDirectory(ByVal theme As String) As String
-        Return GetApplicationThemesDirectory() & "\" & theme
+        Return GetApplicationPath(APPLICATION_APP_THEMES, theme)
     End Function
     Public Function GetApplicationThemesDirectory() As String
-        Return GetApplicationDirectory() & "\" & APPLICATION_APP_THEMES
+        Return GetApplicationPath(APPLICATION_APP_THEMES, Nothing)
     End Function
 
 #End Region

@@ -158,7 +158,7 @@ Public Class ThemeSettings
         Get
             ReInitializeIfNeeded(theme)
             If IsNothing(_EditTable) Then
-                _EditTable = "Tabel Panels\Table Panel.html"
+                _EditTable = "Table Panels\Table Panel.html"
             End If
             Return _EditTable
         End Get
@@ -174,7 +174,7 @@ Public Class ThemeSettings
         Get
             ReInitializeIfNeeded(theme)
             If IsNothing(_ShowTable) Then
-                _ShowTable = "Tabel Panels\Table Panel.html"
+                _ShowTable = "Table Panels\Table Panel.html"
             End If
             Return _ShowTable
         End Get
