@@ -269,24 +269,26 @@ Public Class GridInteractionTests
         End Using
     End Sub
 
-    ' Job 6: Delete is offered for whole rows or columns holding text (not for a cell, nor for rows
+    ' Job 6: Delete is offered for whole rows or columns and for cells holding text (not for rows
     ' a merged area leaves, nor for empty ones) and clears them, reporting their tags.
     <Fact>
-    Public Sub MenusDelete_OnlyWholeRowsOrColumnsWithText()
+    Public Sub MenusDelete_WholeRowsOrColumnsAndCellsWithText()
         Using form As MainForm = ProgramTests.StartOn(ProgramTests.WriteLayout(Layout))
             Dim editor As DataGridEditor = ProgramTests.EditorOf(form)
             Dim grid As Grid = editor.CurrentGrid
             Dim removedTags As New List(Of String)
             AddHandler editor.RemoveFromGrid, Sub(e As RemoveFromGridEventArgs) If e.Tags IsNot Nothing Then removedTags.AddRange(e.Tags.Cast(Of GalvaVik.Parser.Tag)().Select(Function(t) t.Identifier))
-            Assert.False(Offered(grid, At(grid, 3, 2), "cellMenu", "Delete"))
+            Assert.False(Offered(grid, At(grid, 3, 5), "cellMenu", "Delete"))
             Assert.False(Offered(grid, At(grid, 3, -1), "rowHeaderMenu", "Delete"))
             Assert.False(Offered(grid, At(grid, -1, 6), "columnHeaderMenu", "Delete"))
 
             Choose(grid, At(grid, 1, -1), "rowHeaderMenu", "Delete")
             Assert.Equal({"", ""}, {grid.GetCell(1, 0).StringValue, grid.GetCell(1, 2).StringValue})
             Assert.Equal({"L1", "L2"}, removedTags.OrderBy(Function(t) t).ToArray())
+            Choose(grid, At(grid, 3, 2), "cellMenu", "Delete")
+            Assert.Equal({"", "V4"}, {grid.GetCell(3, 2).StringValue, removedTags.Last()})
             Choose(grid, At(grid, -1, 2), "columnHeaderMenu", "Delete")
-            Assert.Equal("", grid.GetCell(3, 2).StringValue)
+            Assert.Equal("", grid.GetCell(4, 2).StringValue)
         End Using
     End Sub
 

@@ -50,6 +50,13 @@ Public Class ProgramTests
             Assert.Equal(DirectCast(grid.CurrentCell, GridCell).StringValue, text.Text)
             Assert.Contains("GEN:Field", text.Text)
         End Using
+        ' A one-section layout: the third cell spans two rows, so the next row's third cell goes to the fourth column.
+        Using form As MainForm = StartOn(WriteLayout("<LayoutDefinition><DataLayout Name=""Repeater""><Row Section=""Repeater"">" & _
+            "<Cell><Value>A</Value></Cell><Cell><Value>B</Value></Cell><Cell><CellAttributes><Attribute Name=""rowspan"" AttributeValue=""2""/></CellAttributes><Value>C</Value></Cell><Cell><Value>D</Value></Cell></Row>" & _
+            "<Row Section=""Repeater""><Cell><Value>E</Value></Cell><Cell><Value>F</Value></Cell><Cell><Value>G</Value></Cell></Row></DataLayout></LayoutDefinition>"), "RecordControlDataView")
+            Dim grid As Grid = EditorOf(form).CurrentGrid
+            Assert.Equal(New String() {"E", "F", "C", "G"}, Enumerable.Range(0, 4).Select(Function(c) grid.GetCell(2, c).SpannedBy.StringValue).ToArray())
+        End Using
     End Sub
 
     <Fact>

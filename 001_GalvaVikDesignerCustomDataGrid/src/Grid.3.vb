@@ -45,8 +45,8 @@ Partial Public Class Grid
 
     Public ReadOnly Property CanDelete() As Boolean Implements ISupportsEdit.CanDelete
         Get
-            ' Delete is offered only when whole rows or columns are selected and at least one
-            ' cell in them holds text.
+            ' Delete is offered when the selected rows or columns cut no merged cell (or none are
+            ' selected) and at least one selected cell holds text.
             If Not IsEntireColumnsOrRowSelected() Then
                 Return False
             End If

@@ -294,7 +294,7 @@ Partial Public Class Grid
     ''' <summary>
     ''' False when a merged cell crosses the top or bottom edge of the row selection, or the
     ''' left or right edge of the column selection, so the selection would cut a span in two.
-    ''' Gives False when no rows or columns are selected.
+    ''' Gives True when no rows or columns are selected.
     ''' </summary>
     Public Function IsEntireColumnsOrRowSelected() As Boolean
         Dim selectedRows As ArrayList = GetSelectedRows()
@@ -311,8 +311,6 @@ Partial Public Class Grid
             If leftGridCol.HasCellMergeToLeft() OrElse rightGridCol.HasCellMergeToRight() Then
                 Return False
             End If
-        Else
-            Return False
         End If
         Return True
     End Function

@@ -302,11 +302,11 @@ Partial Public Class Grid
                                                                      ByRef rowStartHeaderNumber As Integer)
         Dim rowControls As RowControl() = dataLayout.GetRowsByType(rowSection)
         If Not rowControls Is Nothing AndAlso rowControls.Length > 0 Then
-            Dim c As GridCell = GetFirstCellInSection(rowSection)
+            Dim l As System.Collections.ArrayList = GetRowsInSection(rowSection)
+            Dim c As GridCell = CType(l(0), GridRow).Cells(0)
             Dim cells As GridCell(,) = New GridCell(RowCount - 1, ColumnCount - 1) {}
             Dim i, j As Integer
             Dim rowControlIndex As Integer = 0
-            Dim l As System.Collections.ArrayList = GetRowsInSection(rowSection)
 
             For j = 0 To l.Count - 1
                 Dim r As GridRow = l(j)
