@@ -109,11 +109,12 @@ Public Class GridCommands
     End Sub
 
     ''' <summary>
-    ''' The ids given out and every id the grid holds: row and cell id attributes and the
-    ''' identifiers of the gen: and asp: tags.
+    ''' The ids given out and every id the grid holds: the table's, row and cell id attributes and
+    ''' the identifiers of the gen: and asp: tags.
     ''' </summary>
     Private Function UsedIds() As Hashtable
         Dim ids As New Hashtable(_usedIds, StringComparer.OrdinalIgnoreCase)
+        AddId(ids, AttributeType.GetAttributeValue(_editor.GetDataLayout(False).TableAttributes, "id"))
         For Each row As GridRow In _editor.CurrentGrid.Rows
             AddId(ids, AttributeType.GetAttributeValue(row.Attributes, "id"))
             For Each cell As GridCell In row.Cells

@@ -6,7 +6,7 @@ Imports GalvaVik.Designer.CustomDataGrid
 ''' <summary>
 ''' The designer's main window: a DataGridEditor on the layout file named on the command line,
 ''' or on the Table Panel prototype when none is named. Size, location and state come from
-''' DesignerSettings and are stored there on close.
+''' DesignerSettings and are stored there on close, when a pending cell editor edit is committed.
 ''' </summary>
 Public Class MainForm
     Inherits Form
@@ -50,6 +50,10 @@ Public Class MainForm
     End Sub
 
     Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
+        ' The grid takes the focus first, as at a press on it: the commit empties the cell editor's
+        ' tab control, and Mono's TabControl fails when the focus moves out of a removed page into it.
+        editor.CurrentGrid.Focus()
+        If editor.HasChangesOnCellEditor() Then editor.CommitChanges()
         SaveWindowSettings()
         MyBase.OnFormClosing(e)
     End Sub

@@ -112,6 +112,12 @@ Public Class ProgramCommandsTests
             grid.pasteMI_Click(Nothing, EventArgs.Empty)
             Assert.Equal({"c4", "r3", "L4"}, {Id(grid.GetCell(4, 0).Attributes), Id(grid.GetRow(4).Attributes), grid.GetCell(4, 0).GetFormattedValueString()})
         End Using
+        ' The table's own id is taken too.
+        Using form As MainForm = ProgramTests.StartOn(ProgramTests.WriteLayout(Layout.Replace("""AboveNonRepeater"">", """AboveNonRepeater""><TableAttributes><Attribute Name=""id"" AttributeValue=""r2""/></TableAttributes>")))
+            Dim grid As Grid = ProgramTests.EditorOf(form).CurrentGrid
+            grid.InsertRowAbove(1)
+            Assert.Equal("r3", Id(grid.GetRow(1).Attributes))
+        End Using
     End Sub
 
     <Fact>
@@ -126,10 +132,14 @@ Public Class ProgramCommandsTests
             grid.pasteMI_Click(Nothing, EventArgs.Empty)
             grid.pageDirMI_Click(Nothing, EventArgs.Empty)
             Application.DoEvents()
+            ' An edit typed into the cell editor and not yet committed reaches the file on close.
+            SelectCell(grid, 3, 0)
+            ProgramTests.EditorOf(form).CurrentCellEditor.Controls.OfType(Of ActiproSoftware.SyntaxEditor.SyntaxEditor)().First().Text = "<GEN:FieldValue Name=""V9""/>"
+            form.Close()
         End Using
         Using form As MainForm = ProgramTests.StartOn(file)
             Dim grid As Grid = ProgramTests.EditorOf(form).CurrentGrid
-            Assert.Equal(New String() {"L1", "L2", "V1", "", "V2"}, Shown(grid, 1, 0, 1, 2).Concat(Shown(grid, 3, 0, 1)).ToArray())
+            Assert.Equal(New String() {"L1", "L2", "V1", "V9", "V2"}, Shown(grid, 1, 0, 1, 2).Concat(Shown(grid, 3, 0, 1)).ToArray())
             Assert.Equal("<%@ Page %>", grid.LayoutManager.DataLayout.Prolog.Value)
             Assert.Equal({"AboveNonRepeater", "Repeater"}, LayoutDefinition.GetFromXML(file).DataLayout.Select(Function(l) l.Name).ToArray())
         End Using
