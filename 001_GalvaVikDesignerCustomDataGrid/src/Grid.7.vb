@@ -249,11 +249,7 @@ Partial Public Class Grid
     End Function
 
     Public Function IsCtrlKeyDown() As Boolean
-        If (Control.ModifierKeys And Keys.Control) = Keys.Control Then
-            Return True
-        Else
-            Return False
-        End If
+        Return SharedUtils.IsCtrlKeyDown()
     End Function
 
     ''' <summary>

@@ -324,7 +324,6 @@ Partial Public Class Grid
         _collapseSelectionOnMouseUp = False
         If e.Button = MouseButtons.Right Then
             _rightMouseDownInfo = hitInfo
-            _rightMouseDownTag = tagUnderMouse
             _rightMouseDownPoint = e.Location
             ' The menus act on the selection. A tag pressed in a single selected cell becomes its
             ' selected tag, as with the left button.

@@ -80,8 +80,7 @@ Namespace Global.GalvaVik.Parser
                 closeAt = s.IndexOf("--%>", start + 4, StringComparison.Ordinal)
                 Return OtherNode(s, start, If(closeAt < 0, -1, closeAt + 4), "#code", node)
             ElseIf At(s, start, "<%") Then
-                closeAt = s.IndexOf("%>", start + 2, StringComparison.Ordinal)
-                Return OtherNode(s, start, If(closeAt < 0, -1, closeAt + 2), "#code", node)
+                Return OtherNode(s, start, SkipCode(s, start), "#code", node)
             ElseIf At(s, start, "<!--") Then
                 closeAt = s.IndexOf("-->", start + 4, StringComparison.Ordinal)
                 Return OtherNode(s, start, If(closeAt < 0, -1, closeAt + 3), "#comment", node)
