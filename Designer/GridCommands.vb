@@ -52,8 +52,7 @@ Public Class GridCommands
             Case CommandType.ProcessAttributeID
                 command.ReturnObj = NewId(CStr(command.Param))
             Case CommandType.CanEditCopy, CommandType.CanCut
-                command.ReturnObj = grid.GetSelectedTag() IsNot Nothing OrElse grid.GetSelectedCells().Count > 0 OrElse _
-                                    grid.GetSelectedRows().Count > 0 OrElse grid.GetSelectedColumns().Count > 0
+                command.ReturnObj = SelectionKind(grid) <> CopiedKind.None
             Case CommandType.CanEditPaste
                 command.ReturnObj = CanPaste(grid)
             Case CommandType.CopyCells
@@ -134,23 +133,32 @@ Public Class GridCommands
 #Region " Copy and paste "
 
     ''' <summary>
-    ''' Keeps what Copy or Cut takes, in the order the grid's RemoveFromSelection removes it: the
-    ''' selected tag, else the selected cells, rows or columns, as the grid gives them for a drag.
+    ''' What Copy or Cut takes, in the order the grid's RemoveFromSelection removes it: the
+    ''' selected tag, else the selected cells, rows or columns.
+    ''' </summary>
+    Private Shared Function SelectionKind(ByVal grid As Grid) As CopiedKind
+        If grid.GetSelectedTag() IsNot Nothing Then Return CopiedKind.Tag
+        If grid.GetSelectedCells().Count > 0 Then Return CopiedKind.Cells
+        If grid.GetSelectedRows().Count > 0 Then Return CopiedKind.Rows
+        If grid.GetSelectedColumns().Count > 0 Then Return CopiedKind.Columns
+        Return CopiedKind.None
+    End Function
+
+    ''' <summary>
+    ''' Keeps what Copy or Cut takes: the selected tag's markup, or the selection as the grid gives
+    ''' it for a drag.
     ''' </summary>
     Private Sub Keep(ByVal grid As Grid)
-        _copiedKind = CopiedKind.None
-        If grid.GetSelectedTag() IsNot Nothing Then
-            _copiedKind = CopiedKind.Tag
-            _copiedTag = grid.GetSelectedTag().GetFullTagValueWithChild()
-            Return
-        ElseIf grid.GetSelectedCells().Count > 0 Then
-            _copiedKind = CopiedKind.Cells
-        ElseIf grid.GetSelectedRows().Count > 0 Then
-            _copiedKind = CopiedKind.Rows
-        ElseIf grid.GetSelectedColumns().Count > 0 Then
-            _copiedKind = CopiedKind.Columns
-            _copiedColumnCount = grid.GetSelectedColumns().Count
-        End If
+        _copiedKind = SelectionKind(grid)
+        Select Case _copiedKind
+            Case CopiedKind.None
+                Return
+            Case CopiedKind.Tag
+                _copiedTag = grid.GetSelectedTag().GetFullTagValueWithChild()
+                Return
+            Case CopiedKind.Columns
+                _copiedColumnCount = grid.GetSelectedColumns().Count
+        End Select
         _copied = grid.GetDataLayout(True, True).Clone()
     End Sub
 
@@ -237,7 +245,7 @@ Public Class GridCommands
     ''' The markup with a name no other tag uses on each of its gen: and asp: tags. Inner tags go
     ''' first, since renaming a tag rebuilds its content.
     ''' </summary>
-    Private Function FreshNames(ByVal markup As String) As String
+    Friend Function FreshNames(ByVal markup As String) As String
         Dim parser As New ASPXParser()
         parser.Parse(markup)
         Dim tags As ArrayList = parser.GenAndAspInAllDomLevel

@@ -61,7 +61,7 @@ Public Class MainForm
     Private Sub editor_SendCommand(ByVal command As DataGridCommand) Handles editor.SendCommand
         _commands.Answer(command)
         ' The grid stores a new page directive after this handler and raises no LayoutChanged for it.
-        If command.CommandType = CommandType.PageDirective AndAlso command.ReturnObj IsNot Nothing Then BeginInvoke(New MethodInvoker(AddressOf SaveLayout))
+        If command.CommandType = CommandType.PageDirective AndAlso command.ReturnObj IsNot Nothing Then BeginInvoke(New MethodInvoker(Sub() SaveLayout(editor.GetDataLayout(False))))
     End Sub
 
     Private Sub editor_RemoveFromGrid(ByVal e As RemoveFromGridEventArgs) Handles editor.RemoveFromGrid
@@ -73,15 +73,15 @@ Public Class MainForm
     End Sub
 
     Private Sub editor_LayoutChanged(ByVal e As LayoutChangedArgs) Handles editor.LayoutChanged
-        SaveLayout()
+        SaveLayout(e.Layout)
     End Sub
 
     ''' <summary>
     ''' Writes the edited layout back to the layout file the program was started on. Nothing is
     ''' written when it shows the prototype.
     ''' </summary>
-    Private Sub SaveLayout()
-        If _layoutFile <> "" Then LayoutFile.Save(_layoutFile, _definition, editor.GetDataLayout(False))
+    Private Sub SaveLayout(ByVal layout As DataLayout)
+        If _layoutFile <> "" Then LayoutFile.Save(_layoutFile, _definition, layout)
     End Sub
 
     Friend ReadOnly Property Commands() As GridCommands

@@ -1,4 +1,3 @@
-Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 Imports GalvaVik.Designer
 Imports GalvaVik.Designer.Cdf.Generated
@@ -77,8 +76,6 @@ End Class
 Public Class Toolbox
     Inherits TreeView
 
-    Private Shared ReadOnly NamePattern As New Regex("(\sName\s*=\s*"")([^""]*)("")", RegexOptions.IgnoreCase)
-
     Public Sub New()
         Dock = DockStyle.Left
         Width = 160
@@ -128,7 +125,7 @@ Public Class Toolbox
         End If
         Dim html As New List(Of String)
         For Each markup As String In item.GetGenTagPrototype
-            html.Add(NamePattern.Replace(markup, Function(m As Match) m.Groups(1).Value & commands.NewId(m.Groups(2).Value) & m.Groups(3).Value))
+            html.Add(commands.FreshNames(markup))
         Next
         e.HTMLReturn = html.ToArray()
     End Sub
