@@ -59,14 +59,10 @@ Public Class DragDropTests
         Return New Point(rect.Left + content.Left + 4, rect.Top + content.Top + line * (content.Height \ lines) + 1)
     End Function
 
-    Private Shared Function Center(ByVal r As Rectangle) As Point
-        Return New Point(r.Left + r.Width \ 2, r.Top + r.Height \ 2)
-    End Function
-
     ''' <summary>A left press where the user starts a drag; gives what the grid then hands to DoDragDrop.</summary>
     Private Shared Function Press(ByVal grid As Grid, ByVal p As Point) As Object
         Raise(grid, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
-        Return GetType(Grid).GetField("_selectStartInfo", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(grid)
+        Return GridInteractionTests.Field(grid, "_selectStartInfo")
     End Function
 
     ' The tags of the first five cells of a row, a cell's tags joined by "+".
@@ -81,13 +77,13 @@ Public Class DragDropTests
             Dim grid As Grid = ProgramTests.EditorOf(form).CurrentGrid
             ' Row 4 above row 3, by their headers.
             Dim rowHeader3 As Rectangle = grid.GetCellDisplayRectangle(-1, 3, False)
-            Assert.Equal(DragDropEffects.Move, DragTo(grid, Press(grid, Center(grid.GetCellDisplayRectangle(-1, 4, False))), New Point(rowHeader3.Left + 5, rowHeader3.Top + 2)))
+            Assert.Equal(DragDropEffects.Move, DragTo(grid, Press(grid, GridInteractionTests.At(grid, 4, -1)), New Point(rowHeader3.Left + 5, rowHeader3.Top + 2)))
             Assert.Equal("W1|W2|||", Tags(grid, 3))
             Assert.Equal("V1+B1|V2|V3||", Tags(grid, 4))
             Assert.True(DirectCast(grid.Rows(3), GridRow).Selected)
             ' Column 0 to the right of column 2, in every section.
             Dim columnHeader2 As Rectangle = grid.GetCellDisplayRectangle(2, -1, False)
-            Assert.Equal(DragDropEffects.Move, DragTo(grid, Press(grid, Center(grid.GetCellDisplayRectangle(0, -1, False))), New Point(columnHeader2.Right - 3, columnHeader2.Top + 5)))
+            Assert.Equal(DragDropEffects.Move, DragTo(grid, Press(grid, GridInteractionTests.At(grid, -1, 0)), New Point(columnHeader2.Right - 3, columnHeader2.Top + 5)))
             Assert.Equal("L2||L1||", Tags(grid, 1))
             Assert.Equal("V2|V3|V1+B1||", Tags(grid, 4))
             Assert.True(DirectCast(grid.Columns(2), GridColumn).Selected)
@@ -150,7 +146,7 @@ Public Class DragDropTests
         timer.Dispose()
     End Sub
 
-    Private Shared Function Pairs(ByVal attributes() As AttributeType) As String
+    Friend Shared Function Pairs(ByVal attributes() As AttributeType) As String
         If attributes Is Nothing Then Return ""
         Return String.Join(";", attributes.Select(Function(a) a.Name & "=" & a.AttributeValue))
     End Function

@@ -43,7 +43,7 @@ Public Class GridInteractionTests
 
     ' The centre of a cell (row or col -1 for a header), or the end of the text line painted at
     ' height part of its content.
-    Private Shared Function At(ByVal grid As Grid, ByVal row As Integer, ByVal col As Integer, Optional ByVal part As Double = -1) As Point
+    Friend Shared Function At(ByVal grid As Grid, ByVal row As Integer, ByVal col As Integer, Optional ByVal part As Double = -1) As Point
         Dim r As Rectangle = grid.GetCellDisplayRectangle(col, row, False)
         If part < 0 Then Return New Point(r.X + r.Width \ 2, r.Y + r.Height \ 2)
         Dim cell As GridCell = grid.GetCell(row, col)
@@ -52,7 +52,7 @@ Public Class GridInteractionTests
         Return New Point(r.X + cell.Style.Padding.Left + CInt(width) - 1, r.Y + cell.ContentBounds.Y + CInt(cell.ContentBounds.Height * part))
     End Function
 
-    Private Shared Function Field(ByVal grid As Grid, ByVal name As String) As Object
+    Friend Shared Function Field(ByVal grid As Grid, ByVal name As String) As Object
         Return GetType(Grid).GetField(name, Flags).GetValue(grid)
     End Function
 
@@ -105,7 +105,7 @@ Public Class GridInteractionTests
         Using form As MainForm = ProgramTests.StartOn(ProgramTests.WriteLayout(Layout))
             Dim editor As DataGridEditor = ProgramTests.EditorOf(form)
             Dim grid As Grid = editor.CurrentGrid
-            Dim text As SyntaxEditor = editor.CurrentCellEditor.Controls.OfType(Of SyntaxEditor)().First()
+            Dim text As SyntaxEditor = ProgramTests.CellTextOf(editor)
             Dim positions As New List(Of Position)
             AddHandler editor.CellSelectionChanged, Sub(p As Position) positions.Add(p)
 
@@ -168,7 +168,7 @@ Public Class GridInteractionTests
             Dim layouts As New List(Of DataLayout)
             AddHandler editor.LayoutChanged, Sub(e As LayoutChangedArgs) layouts.Add(e.Layout)
             Click(grid, MouseButtons.Left, At(grid, 3, 3))
-            editor.CurrentCellEditor.Controls.OfType(Of SyntaxEditor)().First().Text = "<GEN:FieldValue Name=""V9""/>"
+            ProgramTests.CellTextOf(editor).Text = "<GEN:FieldValue Name=""V9""/>"
             Click(grid, MouseButtons.Left, At(grid, 3, 3))
             Assert.Equal("V9", grid.GetCell(3, 3).GetFormattedValueString())
             Assert.Equal("<GEN:FieldValue Name=""V9""/>", layouts.Last().GetRowsByType(RowSectionType.Repeater)(0).Cell(3).Value)

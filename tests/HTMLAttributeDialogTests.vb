@@ -13,10 +13,6 @@ Public Class HTMLAttributeDialogTests
         Return result
     End Function
 
-    Private Shared Function Text(ByVal attributes() As AttributeType) As String
-        Return String.Join(";", attributes.Select(Function(a) a.Name & "=" & a.AttributeValue))
-    End Function
-
     <Fact>
     Public Sub UpdateAttributesAppliesOnlyTheUsersEditsToEachTag()
         Dim cell1 As AttributeType() = Attrs("class", "x", "width", "10", "id", "c1")
@@ -32,9 +28,9 @@ Public Class HTMLAttributeDialogTests
             list.Rows.RemoveAt(2)
             list.Rows.Add("align", "left")
 
-            Assert.Equal("class=x;width=20;align=left", Text(dlg.UpdateAttributes(cell1)))
-            Assert.Equal("class=y;width=20;align=left", Text(dlg.UpdateAttributes(cell2)))
-            Assert.Equal("class=x;width=10;id=c1", Text(cell1))
+            Assert.Equal("class=x;width=20;align=left", DragDropTests.Pairs(dlg.UpdateAttributes(cell1)))
+            Assert.Equal("class=y;width=20;align=left", DragDropTests.Pairs(dlg.UpdateAttributes(cell2)))
+            Assert.Equal("class=x;width=10;id=c1", DragDropTests.Pairs(cell1))
         End Using
     End Sub
 

@@ -134,7 +134,7 @@ Public Class ProgramCommandsTests
             Application.DoEvents()
             ' An edit typed into the cell editor and not yet committed reaches the file on close.
             SelectCell(grid, 3, 0)
-            ProgramTests.EditorOf(form).CurrentCellEditor.Controls.OfType(Of ActiproSoftware.SyntaxEditor.SyntaxEditor)().First().Text = "<GEN:FieldValue Name=""V9""/>"
+            ProgramTests.CellTextOf(ProgramTests.EditorOf(form)).Text = "<GEN:FieldValue Name=""V9""/>"
             form.Close()
         End Using
         Using form As MainForm = ProgramTests.StartOn(file)

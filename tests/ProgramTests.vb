@@ -27,6 +27,11 @@ Public Class ProgramTests
         Return form.Controls.OfType(Of DataGridEditor)().First()
     End Function
 
+    ' The cell editor's text box, which shows the current cell's markup.
+    Friend Shared Function CellTextOf(ByVal editor As DataGridEditor) As SyntaxEditor
+        Return editor.CurrentCellEditor.Controls.OfType(Of SyntaxEditor)().First()
+    End Function
+
     Friend Shared Function WriteLayout(ByVal xml As String) As String
         Dim file As String = Path.Combine(Path.GetTempPath(), "gv-layout-" & Guid.NewGuid().ToString("N") & ".xml")
         System.IO.File.WriteAllText(file, xml)
@@ -46,7 +51,7 @@ Public Class ProgramTests
             Assert.Equal("L2", grid.GetCell(1, 2).GetFormattedValueString())
             Assert.Equal(New String() {"V1", "V2", "V3"}, Enumerable.Range(0, 3).Select(Function(c) grid.GetCell(3, c).GetFormattedValueString()).ToArray())
             ' The cell editor below shows the current cell's markup.
-            Dim text As SyntaxEditor = EditorOf(form).CurrentCellEditor.Controls.OfType(Of SyntaxEditor)().First()
+            Dim text As SyntaxEditor = CellTextOf(EditorOf(form))
             Assert.Equal(DirectCast(grid.CurrentCell, GridCell).StringValue, text.Text)
             Assert.Contains("GEN:Field", text.Text)
         End Using
