@@ -63,6 +63,9 @@ Public Class CoreTests
         ds.LastOpenApplication = a
         ds.LastOpenApplication = b
         ds.PageFooter = False
+        ds.DatabaseType = DesignerSettings.WhichDatabaseTypeValue.Oracle
+        ds.BlankPage = True
+        ds.DefaultDeploymentFolder = a
         DesignerSettings.ReInitialize(Nothing)
 
         ds = DesignerSettings.Current
@@ -72,6 +75,9 @@ Public Class CoreTests
         Assert.Equal(a, ds.RecentApplication2)
         Assert.Equal("", ds.RecentApplication3)
         Assert.False(ds.PageFooter)
+        Assert.Equal(DesignerSettings.WhichDatabaseTypeValue.Oracle, ds.DatabaseType)
+        Assert.True(ds.BlankPage)
+        Assert.Equal(a, ds.DefaultDeploymentFolder)
     End Sub
 
     ' Slips: EditRecordRow* were reloaded from the ShowRecordRow* keys; the two PanelHeading setters kept True.

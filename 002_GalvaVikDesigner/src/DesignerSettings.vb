@@ -284,11 +284,13 @@ Public Class DesignerSettings
                 _CreateStdPagesOnLink = GetBooleanSetting(ConfigurationKey.CreateStdPagesOnLink, _CreateStdPagesOnLink)
                 If Not IsNothing(GetSetting(ConfigurationKey.DatabaseType)) Then
                     Try
-                        ' Only the exact text MSAccess loads as MSAccess. Any other non-null
-                        ' stored text loads as MSSQLServer.
+                        ' A stored type name (exact case) loads as that type. Any other
+                        ' non-null stored text loads as MSSQLServer.
                         If GetSetting(ConfigurationKey.DatabaseType) = _
                             WhichDatabaseTypeValue.MSAccess.ToString Then
                             _DatabaseType = WhichDatabaseTypeValue.MSAccess
+                        ElseIf System.Enum.IsDefined(GetType(WhichDatabaseTypeValue), GetSetting(ConfigurationKey.DatabaseType)) Then
+                            _DatabaseType = System.Enum.Parse(GetType(WhichDatabaseTypeValue), GetSetting(ConfigurationKey.DatabaseType))
                         Else
                             _DatabaseType = WhichDatabaseTypeValue.MSSQLServer
                         End If
@@ -378,6 +380,7 @@ Public Class DesignerSettings
                 _FieldMaxLength = GetSetting(ConfigurationKey.FieldMaxLength)
                 _PopupThreshold = GetSetting(ConfigurationKey.PopupThreshold)
                 _DefaultDirectory = GetSetting(ConfigurationKey.DefaultDirectory)
+                _DefaultDeploymentFolder = If(GetSetting(ConfigurationKey.DefaultDeploymentFolder), _DefaultDeploymentFolder)
                 ' Each boolean passes its own current field as the default, so the field
                 ' initializer is what a missing or unparseable key yields.
                 _GenerateIncrementDecrementButtons = GetBooleanSetting(ConfigurationKey.GenerateIncrementDecrementButtons, _GenerateIncrementDecrementButtons)
@@ -575,6 +578,9 @@ Public Class DesignerSettings
                 _EditTableScrolling = GetBooleanSetting(ConfigurationKey.EditTableScrolling, _EditTableScrolling)
                 _EditTable = GetBooleanSetting(ConfigurationKey.EditTable, _EditTable)
 
+                _BlankPage = GetBooleanSetting(ConfigurationKey.BlankPage, _BlankPage)
+                _PageWithHeaderAndMenu = GetBooleanSetting(ConfigurationKey.PageWithHeaderAndMenu, _PageWithHeaderAndMenu)
+                _ScrollingContentPage = GetBooleanSetting(ConfigurationKey.ScrollingContentPage, _ScrollingContentPage)
                 _WebReport = GetBooleanSetting(ConfigurationKey.WebReport, _WebReport)
 
                 _ShowTablePanelHeading = GetBooleanSetting(ConfigurationKey.ShowTablePanelHeading, _ShowTablePanelHeading)
