@@ -185,6 +185,8 @@ Public Class CoreTests
         Assert.Equal("<a>1</a>", CacheUtilsCommon.GetFile(f))
         SharedUtils.WriteTextFile(f, "<a>2</a>")
         Assert.Equal("<a>2</a>", CacheUtilsCommon.GetFile(f))
+        SharedUtils.WriteTextFile(Path.Combine(_tmp, "new.txt"), "n", False, False)
+        Assert.Equal("n", File.ReadAllText(Path.Combine(_tmp, "new.txt")))
         File.WriteAllText(f, "<a>3</a>")
         File.SetLastWriteTimeUtc(f, DateTime.UtcNow.AddMinutes(1))
         Assert.Equal("<a>3</a>", CacheUtilsCommon.GetFile(f))

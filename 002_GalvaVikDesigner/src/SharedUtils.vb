@@ -224,7 +224,7 @@ Public Module SharedUtils
                     FileUtils.SetFileReadOnly(filename, False)
                 Else
                     ' check if the file is read only....
-                    Dim ff As FileAttributes = File.GetAttributes(filename)
+                    Dim ff As FileAttributes = If(File.Exists(filename), File.GetAttributes(filename), FileAttributes.Normal)
                     If CBool(ff And FileAttributes.ReadOnly) Then
                         Return
                     End If
@@ -239,16 +239,16 @@ Public Module SharedUtils
 
             Catch ex As System.Exception
 
-                If counter >= 10 Then
-                    Throw ex
-                End If
-
                 Try
                     If Not IsNothing(writer) Then
                         writer.Close()
                     End If
                 Catch
                 End Try
+
+                If counter >= 10 Then
+                    Throw ex
+                End If
 
                 System.Threading.Thread.Sleep(1000) ' wait for a second
                 counter = counter + 1
