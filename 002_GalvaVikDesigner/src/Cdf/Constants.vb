@@ -584,8 +584,8 @@ Public Class Constants
         Public Const PageWithHeaderAndMenu As String = "PageWithHeaderAndMenu"
         Public Const ScrollingContentPage As String = "ScrollingContentPage"
         Public Const WebReport As String = "WebReport"
-        Public Const ShowTableRowSelectionCheckbox As String = "EditTableRowSelectionCheckbox"
-        Public Const EditTableRowSelectionCheckbox As String = "ShowTableRowSelectionCheckbox"
+        Public Const ShowTableRowSelectionCheckbox As String = "ShowTableRowSelectionCheckbox"
+        Public Const EditTableRowSelectionCheckbox As String = "EditTableRowSelectionCheckbox"
 
         '
         'New ODC Keys
