@@ -447,7 +447,7 @@ Public Class AppInfoSettings
             If ps.Name = optionName Then
                 ReturnList.Add(ps)
             Else
-                If ps.Value.GetType Is GetType(PropertyTable) Then
+                If Not IsNothing(ps.Value) AndAlso ps.Value.GetType Is GetType(PropertyTable) Then
                     tmpRL = GetAllOptions(optionName, pth & "/" & ps.Name, ps.Value)
                     If Not IsNothing(tmpRL) AndAlso tmpRL.Length > 0 Then
                         ReturnList.AddRange(tmpRL)
@@ -935,7 +935,7 @@ Public Class AppInfoSettings
         ' Values are listed first, sorted by name, then each group followed by its subtree. Each
         ' line starts with 4*(level+1) dashes, so level 0 gives "----Name = x".
         For Each ps In pt.Properties
-            If ps.Value.GetType Is GetType(PropertyTable) Then
+            If Not IsNothing(ps.Value) AndAlso ps.Value.GetType Is GetType(PropertyTable) Then
                 tablelist.Add(ps.Name)
             Else
                 valuelist.Add(ps.Name)
@@ -951,7 +951,7 @@ Public Class AppInfoSettings
         For Each vname In valuelist
             Dim valu As String = ""
             If valueflg Then
-                valu = " = " & pt(vname).Value.ToString
+                valu = " = " & Convert.ToString(pt(vname).Value)
             End If
 
             buf.AppendLine("".PadLeft(4 * (level + 1), "-"c) & vname & valu)
