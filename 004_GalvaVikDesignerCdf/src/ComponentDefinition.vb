@@ -617,21 +617,25 @@ Public Class ComponentDefinition
     End Function
 
     Private Function validateCdf(ByVal xmlReader As XmlTextReader) As String
-        Dim validatingReader As XmlValidatingReader = _
-            New XmlValidatingReader(xmlReader)
+        Dim settings As New XmlReaderSettings()
+        Dim validatingReader As XmlReader
         Dim tmp As String
 
-        validatingReader.ValidationType = System.Xml.ValidationType.Schema
+        settings.ValidationType = System.Xml.ValidationType.Schema
 
         ' The schema is loaded from the designer's XML folder on the first validation and kept
         ' in the shared field. Later validations in any instance reuse it.
         If IsNothing(_CdfSchema) Then
-            validatingReader.Schemas.Add("http://www.galvavik.com/designer", _
+            _CdfSchema = settings.Schemas.Add("http://www.galvavik.com/designer", _
                        SharedUtils.GetDesignerPath("XML", "CdfSchema.xsd"))
-            _CdfSchema = validatingReader.Schemas("http://www.galvavik.com/designer")
         Else
-            validatingReader.Schemas.Add(_CdfSchema)
+            settings.Schemas.Add(_CdfSchema)
         End If
+        ' As in readCdf, references in the document itself (DTD, entities, schema locations)
+        ' are not resolved.
+        xmlReader.XmlResolver = Nothing
+        settings.XmlResolver = Nothing
+        validatingReader = System.Xml.XmlReader.Create(xmlReader, settings)
 
         Try
             ' Reading the whole document is what drives validation. With no
