@@ -255,6 +255,8 @@ Public Class CdfTests
             cd.CreateOrUpdateCompositorPassthroughAttribute("btnSearch" & panel, "Button-CommandName", "Search")
         Next
         cd.AddCompositor("btnPage", Group("btnPage", "ImageButton"))
+        cd.AddCompositor("btnSaveP1", Group("btnSaveP1", "Button", "InsideControl", "P1"))
+        cd.CreateOrUpdateCompositorPassthroughAttribute("btnSaveP1", "Button-CommandName", "Save")
         Assert.Equal("btnSearchP1", Names(cd.GetSearchButtons("P1")))
     End Sub
 
@@ -292,6 +294,7 @@ Public Class CdfTests
         Assert.True(g.IsRecordInfoPropertyExists("key", True))
         g.RemoveRecordInfoProperty("key", True)
         Assert.Empty(g.GetRecordInfoPropertyNames())
+        Assert.Equal("", g.GetRecordInfoAttribute("Key"))
 
         ' Queries.
         Assert.False(g.HasQuerys())
@@ -390,23 +393,25 @@ Public Class CdfTests
         Assert.Equal("Customers", qd.GetAllTableAliases()("c"))
         Assert.Throws(Of ArgumentException)(Sub() qd.AddWhereClause(1, New Hashtable From {{"TableAlias", "o"}}))
 
-        For i As Integer = 1 To 3
+        For i As Integer = 1 To 11
             qd.AddWhereClause(i, New Hashtable From {{"TableAlias", "c"}, {"Field", "F" & i}})
         Next
         Assert.Equal("2", qd.GetWhereClause(2)("Position"))
         Assert.Throws(Of ArgumentException)(Sub() qd.AddWhereClause(2, New Hashtable))
 
+        ' The clauses after the removed one move up one place each, in the order of their positions.
         qd.RemoveWhereClause(2)
-        Assert.Equal(2, qd.whereClauses.Count)
+        Assert.Equal(10, qd.whereClauses.Count)
         Assert.Equal("F3", qd.GetWhereClause(2)("Field"))
         Assert.Equal("2", qd.GetWhereClause(2)("Position"))
-        Assert.Throws(Of ArgumentException)(Sub() qd.GetWhereClause(3))
-        Assert.Throws(Of ArgumentException)(Sub() qd.RemoveWhereClause(3))
+        Assert.Equal("F11", qd.GetWhereClause(10)("Field"))
+        Assert.Throws(Of ArgumentException)(Sub() qd.GetWhereClause(11))
+        Assert.Throws(Of ArgumentException)(Sub() qd.RemoveWhereClause(11))
 
         qd.UpdateWhereClause(1, New Hashtable From {{"Field", "G"}, {"Position", "9"}})
         Assert.Equal("1", qd.GetWhereClause(1)("Position"))
         Assert.Equal("G", qd.GetWhereClause(1)("Field"))
-        Assert.Throws(Of ArgumentException)(Sub() qd.UpdateWhereClause(5, New Hashtable))
+        Assert.Throws(Of ArgumentException)(Sub() qd.UpdateWhereClause(11, New Hashtable))
 
         Assert.True(qd.TableAliasExists("c"))
         qd.RemoveTableAlias("c")

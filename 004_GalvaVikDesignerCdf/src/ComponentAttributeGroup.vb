@@ -315,8 +315,8 @@ Public Class ComponentAttributeGroup
         Else
             Dim msg As String
             ' CStr turns a missing Name into "", so the message still builds. The file path comes
-            ' from the parent set in the constructor or through setParent.
-            msg = "Attribute " & name & " does not exist in compositor " & CStr(attributes.Item("Name")) & " in file " & componentDef.GetCdfPath()
+            ' from the parent set in the constructor or through setParent; without a parent it is "".
+            msg = "Attribute " & name & " does not exist in compositor " & CStr(attributes.Item("Name")) & " in file " & If(componentDef Is Nothing, "", componentDef.GetCdfPath())
             Throw New ArgumentException(msg)
         End If
     End Function
@@ -377,7 +377,7 @@ Public Class ComponentAttributeGroup
             attributes.Remove(name)
         Else
             Dim msg As String = "Attribute " & name & " does not exist in compositor " & _
-                                CStr(attributes.Item("Name")) & " in file " & componentDef.GetCdfPath()
+                                CStr(attributes.Item("Name")) & " in file " & If(componentDef Is Nothing, "", componentDef.GetCdfPath())
             Throw New ArgumentException(msg)
         End If
 
@@ -583,6 +583,7 @@ Public Class ComponentAttributeGroup
 
     Public Function GetRecordInfoAttribute(ByVal name As String, ByVal ignoreCase As Boolean) As String
         Dim v As RecordInfoValue = GetRecordInfoProperty(name, ignoreCase)
+        If IsNothing(v) Then Return ""
         Return v.Value
     End Function
 

@@ -168,7 +168,7 @@ Public Class ComponentDefinition
     End Sub
 
     Private Function getXmlComposedOf() As Cdf.Generated.ContainedComponentType()
-        Dim result(subComponentAttributeGroups.Count) As Cdf.Generated.ContainedComponentType
+        Dim result(subComponentAttributeGroups.Count - 1) As Cdf.Generated.ContainedComponentType
         Dim compositorInfo As DictionaryEntry
         Dim compositorAttributes As ComponentAttributeGroup
 
@@ -873,9 +873,9 @@ Public Class ComponentDefinition
         End If
 
         For Each searchButtonAttributeGroup In subComponentAttributeGroups.Values
-            ' A group matches when its Type is "Button", or when its Button-CommandName property
-            ' is "Search", and it is inside the given panel.
-            If (searchButtonAttributeGroup.GetAttribute("Type") = "Button" OrElse searchButtonAttributeGroup.IsPropertyExists("Button-CommandName", False) AndAlso searchButtonAttributeGroup.GetPropertyString("Button-CommandName", False) = "Search") AndAlso searchButtonAttributeGroup.IsAttributePresent("InsideControl") AndAlso searchButtonAttributeGroup.GetAttribute("InsideControl") = panelControlName Then
+            ' A group matches when its Type is "Button", its Button-CommandName property is
+            ' "Search", and it is inside the given panel.
+            If searchButtonAttributeGroup.GetAttribute("Type") = "Button" AndAlso searchButtonAttributeGroup.IsPropertyExists("Button-CommandName", False) AndAlso searchButtonAttributeGroup.GetPropertyString("Button-CommandName", False) = "Search" AndAlso searchButtonAttributeGroup.IsAttributePresent("InsideControl") AndAlso searchButtonAttributeGroup.GetAttribute("InsideControl") = panelControlName Then
                 lstSearchButtons.Add(searchButtonAttributeGroup)
             End If
         Next

@@ -121,10 +121,11 @@ Public Class ComponentDefinitionTypes
             ' A new list is built instead of rekeying in place, so the list being enumerated
             ' is never changed. Example: removing 2 from keys 1, 2, 3 leaves 1, 2, and the
             ' former clause 3 is now keyed and labelled 2. Numbering restarts at 1 even if the
-            ' original keys started elsewhere.
+            ' original keys started elsewhere. The clauses are taken in the numeric order of their
+            ' keys, since the list sorts its string keys as text ("10" before "2").
             Dim newSortedWhereClauses As SortedList = New SortedList
             Dim wc As IDictionary
-            Dim it As IDictionaryEnumerator = whereClauses.GetEnumerator
+            Dim it As IDictionaryEnumerator = New SortedList(whereClauses, Comparer(Of String).Create(Function(a, b) If(Val(a) = Val(b), String.CompareOrdinal(a, b), Val(a).CompareTo(Val(b))))).GetEnumerator
             While it.MoveNext()
                 tempEntry = it.Current
                 wc = tempEntry.Value
