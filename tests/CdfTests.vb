@@ -219,6 +219,8 @@ Public Class CdfTests
         Assert.True(cd.RenameCompositor("fvName", "fvFullName"))
         Assert.False(cd.IsCompositorExisting("fvName"))
         Assert.Equal("fvFullName", cd.GetCompositor("fvFullName").Name)
+        Assert.Throws(Of ArgumentException)(Function() cd.RenameCompositor("fvFullName", "lblName"))
+        Assert.Equal("fvFullName", cd.GetCompositor("fvFullName").Name)
         Assert.True(cd.UpdateCompositorAttribute("fvFullName", "Field", "FullName"))
         Assert.Equal("fvFullName", cd.GetFieldValue("OrdersTable", "FullName").Name)
         Assert.True(cd.RemoveCompositor("btnAdd"))
@@ -313,10 +315,12 @@ Public Class CdfTests
         g.RemoveQuerys()
         Assert.False(g.HasQuerys())
 
-        ' Clone copies attributes and typed passthrough values, not record info.
+        ' Clone copies attributes (a list as a list) and typed passthrough values, not record info.
         g.AddOrModifyRecordInfoProperty("Key", "CityID")
+        g.GetAttributes().Add("SpecifiedItems", New ArrayList From {"Paris"})
         Dim c As ComponentAttributeGroup = g.Clone()
         Assert.Equal("fvCity", c.Name)
+        Assert.Equal(New ArrayList From {"Paris"}, c.GetAttributes()("SpecifiedItems"))
         Assert.Equal("InlineUnencoded", c.GetProperty("Field").Type)
         Assert.Empty(c.GetSortedRecordInfoProperties())
         c.CreateOrUpdateAttribute("Type", "Label")

@@ -193,7 +193,12 @@ Public Class ComponentAttributeGroup
             ' attributes
             Dim attributeEnum As IDictionaryEnumerator = attributes.GetEnumerator
             While attributeEnum.MoveNext
-                compositor.CreateOrUpdateAttribute(attributeEnum.Key.ToString, attributeEnum.Value.ToString)
+                ' A list (SpecifiedItems) is copied as a new list, not as its type name.
+                If TypeOf attributeEnum.Value Is ArrayList Then
+                    compositor.GetAttributes().Item(attributeEnum.Key) = New ArrayList(CType(attributeEnum.Value, ArrayList))
+                Else
+                    compositor.CreateOrUpdateAttribute(attributeEnum.Key.ToString, attributeEnum.Value.ToString)
+                End If
             End While
 
         End If

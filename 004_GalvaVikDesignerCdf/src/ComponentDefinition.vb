@@ -1300,8 +1300,8 @@ Public Class ComponentDefinition
     End Sub
 
     ''' <summary>
-    ''' The new name must not already be a compositor key, because the re-keying in
-    ''' UpdateCompositorAttribute adds the group under it.
+    ''' A new name that is already another compositor's key throws ArgumentException from
+    ''' UpdateCompositorAttribute, and nothing is changed.
     ''' </summary>
     Public Function RenameCompositor(ByVal oldCompositorName As String, _
           ByVal newCompositorName As String) As Boolean
@@ -1443,6 +1443,9 @@ Public Class ComponentDefinition
         End If
         Dim compAttrGrp As ComponentAttributeGroup = _
          CType(subComponentAttributeGroups.Item(compositorName), ComponentAttributeGroup)
+        If attributeName = "Name" AndAlso attributeValue <> compositorName AndAlso subComponentAttributeGroups.Contains(attributeValue) Then
+            Throw New ArgumentException("Compositor " & attributeValue & " has already been added to Self")
+        End If
 
         ' After any update the group is removed and re-added under its current "Name"
         ' attribute. An update to "Name" therefore renames the key, and updates to other
