@@ -193,7 +193,12 @@ Public Class ComponentAttributeGroup
             ' attributes
             Dim attributeEnum As IDictionaryEnumerator = attributes.GetEnumerator
             While attributeEnum.MoveNext
-                compositor.CreateOrUpdateAttribute(attributeEnum.Key.ToString, attributeEnum.Value.ToString)
+                ' A list (SpecifiedItems) is copied as a new list, not as its type name.
+                If TypeOf attributeEnum.Value Is ArrayList Then
+                    compositor.GetAttributes().Item(attributeEnum.Key) = New ArrayList(CType(attributeEnum.Value, ArrayList))
+                Else
+                    compositor.CreateOrUpdateAttribute(attributeEnum.Key.ToString, attributeEnum.Value.ToString)
+                End If
             End While
 
         End If
@@ -315,8 +320,8 @@ Public Class ComponentAttributeGroup
         Else
             Dim msg As String
             ' CStr turns a missing Name into "", so the message still builds. The file path comes
-            ' from the parent set in the constructor or through setParent.
-            msg = "Attribute " & name & " does not exist in compositor " & CStr(attributes.Item("Name")) & " in file " & componentDef.GetCdfPath()
+            ' from the parent set in the constructor or through setParent; without a parent it is "".
+            msg = "Attribute " & name & " does not exist in compositor " & CStr(attributes.Item("Name")) & " in file " & If(componentDef Is Nothing, "", componentDef.GetCdfPath())
             Throw New ArgumentException(msg)
         End If
     End Function
@@ -377,7 +382,7 @@ Public Class ComponentAttributeGroup
             attributes.Remove(name)
         Else
             Dim msg As String = "Attribute " & name & " does not exist in compositor " & _
-                                CStr(attributes.Item("Name")) & " in file " & componentDef.GetCdfPath()
+                                CStr(attributes.Item("Name")) & " in file " & If(componentDef Is Nothing, "", componentDef.GetCdfPath())
             Throw New ArgumentException(msg)
         End If
 
@@ -583,6 +588,7 @@ Public Class ComponentAttributeGroup
 
     Public Function GetRecordInfoAttribute(ByVal name As String, ByVal ignoreCase As Boolean) As String
         Dim v As RecordInfoValue = GetRecordInfoProperty(name, ignoreCase)
+        If IsNothing(v) Then Return ""
         Return v.Value
     End Function
 

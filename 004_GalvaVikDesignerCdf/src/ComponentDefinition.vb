@@ -168,7 +168,7 @@ Public Class ComponentDefinition
     End Sub
 
     Private Function getXmlComposedOf() As Cdf.Generated.ContainedComponentType()
-        Dim result(subComponentAttributeGroups.Count) As Cdf.Generated.ContainedComponentType
+        Dim result(subComponentAttributeGroups.Count - 1) As Cdf.Generated.ContainedComponentType
         Dim compositorInfo As DictionaryEntry
         Dim compositorAttributes As ComponentAttributeGroup
 
@@ -617,21 +617,25 @@ Public Class ComponentDefinition
     End Function
 
     Private Function validateCdf(ByVal xmlReader As XmlTextReader) As String
-        Dim validatingReader As XmlValidatingReader = _
-            New XmlValidatingReader(xmlReader)
+        Dim settings As New XmlReaderSettings()
+        Dim validatingReader As XmlReader
         Dim tmp As String
 
-        validatingReader.ValidationType = System.Xml.ValidationType.Schema
+        settings.ValidationType = System.Xml.ValidationType.Schema
 
         ' The schema is loaded from the designer's XML folder on the first validation and kept
         ' in the shared field. Later validations in any instance reuse it.
         If IsNothing(_CdfSchema) Then
-            validatingReader.Schemas.Add("http://www.galvavik.com/designer", _
+            _CdfSchema = settings.Schemas.Add("http://www.galvavik.com/designer", _
                        SharedUtils.GetDesignerPath("XML", "CdfSchema.xsd"))
-            _CdfSchema = validatingReader.Schemas("http://www.galvavik.com/designer")
         Else
-            validatingReader.Schemas.Add(_CdfSchema)
+            settings.Schemas.Add(_CdfSchema)
         End If
+        ' As in readCdf, references in the document itself (DTD, entities, schema locations)
+        ' are not resolved.
+        xmlReader.XmlResolver = Nothing
+        settings.XmlResolver = Nothing
+        validatingReader = System.Xml.XmlReader.Create(xmlReader, settings)
 
         Try
             ' Reading the whole document is what drives validation. With no
@@ -869,9 +873,9 @@ Public Class ComponentDefinition
         End If
 
         For Each searchButtonAttributeGroup In subComponentAttributeGroups.Values
-            ' A group matches when its Type is "Button", or when its Button-CommandName property
-            ' is "Search", and it is inside the given panel.
-            If (searchButtonAttributeGroup.GetAttribute("Type") = "Button" OrElse searchButtonAttributeGroup.IsPropertyExists("Button-CommandName", False) AndAlso searchButtonAttributeGroup.GetPropertyString("Button-CommandName", False) = "Search") AndAlso searchButtonAttributeGroup.IsAttributePresent("InsideControl") AndAlso searchButtonAttributeGroup.GetAttribute("InsideControl") = panelControlName Then
+            ' A group matches when its Type is "Button", its Button-CommandName property is
+            ' "Search", and it is inside the given panel.
+            If searchButtonAttributeGroup.GetAttribute("Type") = "Button" AndAlso searchButtonAttributeGroup.IsPropertyExists("Button-CommandName", False) AndAlso searchButtonAttributeGroup.GetPropertyString("Button-CommandName", False) = "Search" AndAlso searchButtonAttributeGroup.IsAttributePresent("InsideControl") AndAlso searchButtonAttributeGroup.GetAttribute("InsideControl") = panelControlName Then
                 lstSearchButtons.Add(searchButtonAttributeGroup)
             End If
         Next
@@ -1296,8 +1300,8 @@ Public Class ComponentDefinition
     End Sub
 
     ''' <summary>
-    ''' The new name must not already be a compositor key, because the re-keying in
-    ''' UpdateCompositorAttribute adds the group under it.
+    ''' A new name that is already another compositor's key throws ArgumentException from
+    ''' UpdateCompositorAttribute, and nothing is changed.
     ''' </summary>
     Public Function RenameCompositor(ByVal oldCompositorName As String, _
           ByVal newCompositorName As String) As Boolean
@@ -1439,6 +1443,9 @@ Public Class ComponentDefinition
         End If
         Dim compAttrGrp As ComponentAttributeGroup = _
          CType(subComponentAttributeGroups.Item(compositorName), ComponentAttributeGroup)
+        If attributeName = "Name" AndAlso attributeValue <> compositorName AndAlso subComponentAttributeGroups.Contains(attributeValue) Then
+            Throw New ArgumentException("Compositor " & attributeValue & " has already been added to Self")
+        End If
 
         ' After any update the group is removed and re-added under its current "Name"
         ' attribute. An update to "Name" therefore renames the key, and updates to other
