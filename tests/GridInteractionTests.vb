@@ -117,6 +117,13 @@ Public Class GridInteractionTests
             Assert.Equal(grid.GetCell(3, 0).StringValue, text.Text)
             Assert.Equal(3, positions.Last().SelectedRow)
 
+            ' A press on the last pixel row of a three-line cell's text picks its last tag.
+            grid.GetCell(4, 1).StringValue = "<GEN:FieldValue Name=""V5""/> <GEN:FieldValue Name=""V7""/> <GEN:FieldValue Name=""V8""/>"
+            grid.Refresh()
+            Dim h As Integer = grid.GetCell(4, 1).ContentBounds.Height
+            Click(grid, MouseButtons.Left, At(grid, 4, 1, (h - 1) / h))
+            Assert.Equal("V8", grid.GetSelectedTag().Identifier)
+
             ' The covered part of the merged area selects it without a tag; Up skips the header.
             Click(grid, MouseButtons.Left, At(grid, 4, 0))
             Assert.Null(grid.GetSelectedTag())

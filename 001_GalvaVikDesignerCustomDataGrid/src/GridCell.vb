@@ -416,14 +416,15 @@ Public Class GridCell
             Return -1
         End If
 
-        rowHeight = contentRect.Height \ tags.Length
+        rowHeight = Math.Max(contentRect.Height \ tags.Length, 1)
         offsetRelative = mousePos.Y - (cellRect.Top + contentRect.Top)
         ' Measured from where Paint draws the text: Mono's ContentBounds starts at the cell's left
         ' edge, not inside the padding.
         offsetAbsolute = mousePos.X - (cellRect.Left + Style.Padding.Left + 1)
 
         If offsetRelative >= 0 AndAlso offsetRelative < contentRect.Height AndAlso offsetAbsolute < contentRect.Width Then
-            tagRow = offsetRelative \ (rowHeight)
+            ' The pixels left over below the last whole line belong to the last line.
+            tagRow = Math.Min(offsetRelative \ (rowHeight), tags.Length - 1)
 
             ' A hit counts only when the pointer is over the measured width of that line's text,
             ' not the blank space to its right.
