@@ -179,7 +179,7 @@ Partial Public Class Grid
             Return 0
         End If
         ' Determine the line distance
-        alignTo = contentRect.Height \ buffer.Length
+        alignTo = Math.Max(contentRect.Height \ buffer.Length, 1)
 
         ' A cell covered by another cell's merge always inserts after the root's last line.
         If cell.SpannedBy IsNot cell Then
@@ -204,6 +204,11 @@ Partial Public Class Grid
 
         If insertIndex < 0 Then
             insertIndex = 0
+        End If
+        ' Rounding the last pixels of a height that is no multiple of the line count can pass the
+        ' last line.
+        If insertIndex > buffer.Length Then
+            insertIndex = buffer.Length
         End If
 
         ' A click to the right of the text of the line above or below the gap appends after
