@@ -162,6 +162,12 @@ Public Class GridInteractionTests
             ' Tab and Enter reach OnKeyDown, as Windows gives them to it.
             Assert.True(CBool(GetType(Grid).GetMethod("IsInputKey", Flags).Invoke(grid, New Object() {Keys.Shift Or Keys.Tab})))
             Assert.True(CBool(GetType(Grid).GetMethod("IsInputKey", Flags).Invoke(grid, New Object() {Keys.Enter})))
+
+            ' Ctrl+Home's cell, the first under a section header, is none once every section has
+            ' lost its rows.
+            Assert.Same(grid.GetCell(1, 0), grid.GetFirstCellInGrid())
+            grid.RemoveRows(New ArrayList(grid.Rows.Cast(Of GridRow)().Where(Function(r) Not r.IsSectionHeader).ToList()), False, True)
+            Assert.Null(grid.GetFirstCellInGrid())
         End Using
     End Sub
 

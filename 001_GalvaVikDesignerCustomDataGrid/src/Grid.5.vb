@@ -512,7 +512,7 @@ Partial Public Class Grid
         Dim row As Integer
         For row = 0 To Rows.Count - 1
             If GetRow(row).IsSectionHeader Then
-                If Not GetRow(row + 1).IsSectionHeader Then
+                If GetRow(row + 1) IsNot Nothing AndAlso Not GetRow(row + 1).IsSectionHeader Then
                     Return GetCell(row + 1, 0)
                 End If
             End If
