@@ -300,6 +300,11 @@ Public Class GridInteractionTests
             Assert.Equal({"L1", "L2"}, removedTags.OrderBy(Function(t) t).ToArray())
             Choose(grid, At(grid, 3, 2), "cellMenu", "Delete")
             Assert.Equal({"", "V4"}, {grid.GetCell(3, 2).StringValue, removedTags.Last()})
+            ' A merged cell cleared (Edit > Delete) keeps its id on the cell that owned it alone.
+            grid.GetCell(3, 0).SetAttributes(AttributeType.AddOrUpdateAttribute(grid.GetCell(3, 0).Attributes, "id", "c1"), False)
+            grid.SetSpannedCellSelected(0, 3, 1, 1)
+            grid.deleteMI_Click(Nothing, EventArgs.Empty)
+            Assert.Equal({"c1", ""}, {AttributeType.GetAttributeValue(grid.GetCell(3, 0).Attributes, "id"), AttributeType.GetAttributeValue(grid.GetCell(4, 0).Attributes, "id")})
             Choose(grid, At(grid, -1, 2), "columnHeaderMenu", "Delete")
             Assert.Equal("", grid.GetCell(4, 2).StringValue)
         End Using

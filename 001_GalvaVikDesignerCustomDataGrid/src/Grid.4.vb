@@ -242,7 +242,10 @@ Partial Public Class Grid
             cell.CellSpan = 1
             ' Order matters here. The cell takes its span owner's attributes while SpannedBy
             ' still points at the owner, and only then becomes its own owner.
-            cell.SetAttributes(cell.SpannedBy.Attributes, True)
+            ' A covered cell leaves the owner's id to the owner, as UnmergeCells does.
+            Dim attributes As AttributeType() = cell.SpannedBy.Attributes
+            If cell.SpannedBy IsNot cell Then attributes = AttributeType.RemoveAttribute(attributes, "id")
+            cell.SetAttributes(attributes, True)
             cell.SpannedBy = cell
             If raiseTagRemoveEvent Then
                 RaiseEvent RemoveFromGrid(New RemoveFromGridEventArgs(genAndAspTagsToRemove, emptyArray))
