@@ -256,6 +256,8 @@ Public Class GridInteractionTests
             Choose(grid, At(grid, 2, -1), "sectionHeaderMenu", "Insert Row")
             Assert.False(grid.GetRow(3).IsSectionHeader)
             Assert.Equal({"V1", "V2"}, grid.GetCell(4, 0).FormattedValueArray())
+            ' The header stays current, and the cell editor empty and read-only.
+            Assert.True(ProgramTests.CellTextOf(editor).ReadOnly)
         End Using
     End Sub
 

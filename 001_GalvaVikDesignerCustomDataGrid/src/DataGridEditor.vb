@@ -154,7 +154,13 @@ Public Class DataGridEditor
 
     Private Sub dataGridView_LayoutChanged(ByVal e As LayoutChangedArgs) Handles dataGridView.LayoutChanged
         'Force a tabitem reload on the currentCell as layout happens affest this tab.
-        cellEditor.SetCell(dataGridView.CurrentCell)
+        ' As in UpdateCellEditor, a section header clears the editor and a spanned cell is edited
+        ' through the cell that spans it.
+        If dataGridView.CurrentCell Is Nothing OrElse CType(dataGridView.CurrentCell, GridCell).IsSectionHeader Then
+            cellEditor.SetCell(CType(Nothing, GridCell))
+        Else
+            cellEditor.SetCell(CType(dataGridView.CurrentCell, GridCell).SpannedBy)
+        End If
         RaiseEvent LayoutChanged(e)
     End Sub
 
