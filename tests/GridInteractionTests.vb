@@ -258,6 +258,14 @@ Public Class GridInteractionTests
             Assert.Equal({"V1", "V2"}, grid.GetCell(4, 0).FormattedValueArray())
             ' The header stays current, and the cell editor empty and read-only.
             Assert.True(ProgramTests.CellTextOf(editor).ReadOnly)
+
+            ' Insert Row Below after a right press on a column header, where no row is selected,
+            ' inserts none.
+            rows = grid.RowCount
+            Click(grid, MouseButtons.Right, At(grid, -1, 1))
+            DirectCast(Field(grid, "columnHeaderMenu"), ContextMenuStrip).Close()
+            grid.insertRowBelowMI_Click(Nothing, EventArgs.Empty)
+            Assert.Equal(rows, grid.RowCount)
         End Using
     End Sub
 

@@ -358,7 +358,7 @@ Partial Public Class Grid
             Dim bottomMostCell As GridCell = GetCell(cell.RowIndex + cell.RowSpan - 1, cell.ColumnIndex + cell.CellSpan - 1)
             Dim rowIndex As Integer = bottomMostCell.RowIndex
             InsertRowBelow(rowIndex + 1, 1)
-        ElseIf row.IsSectionHeader Then
+        ElseIf row IsNot Nothing AndAlso row.IsSectionHeader Then
             InsertRowBelow(row.Index + 1, 1)
         Else
             ' Must be a row or column selection
