@@ -124,6 +124,19 @@ Public Class DragDropTests
             Assert.Equal(New String() {"L2"}, grid.GetCell(1, 1).FormattedValueArray())
             ' The layout file carries the drop.
             Assert.Contains("Button1", System.IO.File.ReadAllText(file))
+
+            ' A drag that moves down to the bottom edge scrolls one row, also with the grid lower
+            ' in its parent.
+            grid.Dock = DockStyle.None
+            grid.SetBounds(0, 40, 600, 200)
+            Dim first As Integer = grid.FirstDisplayedScrollingRowIndex
+            Dim obj As New DataObject(Node(form, "Button"))
+            Raise(grid, "OnDragOver", DragArgs(grid, obj, New Point(200, 100)))
+            For i As Integer = 1 To 3
+                Raise(grid, "OnDragOver", DragArgs(grid, obj, New Point(200, 190)))
+            Next
+            Raise(grid, "OnDragLeave", EventArgs.Empty)
+            Assert.Equal(first + 1, grid.FirstDisplayedScrollingRowIndex)
         End Using
     End Sub
 

@@ -48,13 +48,13 @@ Partial Public Class Grid
                     ' Scroll up one row only when the pointer is within a header height of the
                     ' top, the grid is not at its first row, and the pointer has moved up since
                     ' the anchor. Vertical scrolling is skipped while columns are selected.
-                    If e.Y <= Me.PointToScreen(New Point(Me.Location.X, Me.Location.Y)).Y + Me.Columns(0).HeaderCell.Size.Height AndAlso Me.FirstDisplayedScrollingRowIndex > 0 AndAlso clientPoint.Y < Me._autoScrollPoint.Y Then
+                    If e.Y <= Me.PointToScreen(New Point(0, 0)).Y + Me.Columns(0).HeaderCell.Size.Height AndAlso Me.FirstDisplayedScrollingRowIndex > 0 AndAlso clientPoint.Y < Me._autoScrollPoint.Y Then
                         Me.FirstDisplayedScrollingRowIndex = Me.FirstDisplayedScrollingRowIndex - 1
                         scrolled = True
                     End If
                     ' The bottom zone is the last 20 pixels, and the pointer must have moved down
                     ' since the anchor.
-                    If e.Y >= Me.PointToScreen(New Point(Me.Location.X + Me.Width, Me.Location.Y + Me.Height)).Y - 20 AndAlso Me.FirstDisplayedScrollingRowIndex < Me.RowCount - 1 AndAlso clientPoint.Y > Me._autoScrollPoint.Y Then
+                    If e.Y >= Me.PointToScreen(New Point(Me.Width, Me.Height)).Y - 20 AndAlso Me.FirstDisplayedScrollingRowIndex < Me.RowCount - 1 AndAlso clientPoint.Y > Me._autoScrollPoint.Y Then
                         Me.FirstDisplayedScrollingRowIndex = Me.FirstDisplayedScrollingRowIndex + 1
                         scrolled = True
                     End If
@@ -62,7 +62,7 @@ Partial Public Class Grid
 
                 ' Horizontal scrolling is skipped while rows are selected.
                 If Me.GetSelectedRows().Count = 0 Then
-                    If e.X <= Me.PointToScreen(New Point(Me.Location.X, Me.Location.Y)).X + Me.Rows(0).HeaderCell.Size.Width AndAlso Me.FirstDisplayedScrollingColumnIndex >= 0 AndAlso clientPoint.X < Me._autoScrollPoint.X Then
+                    If e.X <= Me.PointToScreen(New Point(0, 0)).X + Me.Rows(0).HeaderCell.Size.Width AndAlso Me.FirstDisplayedScrollingColumnIndex >= 0 AndAlso clientPoint.X < Me._autoScrollPoint.X Then
                         ' Column 0 is already first, but ScrollPosition is above 0. Stepping to 1
                         ' and back to 0 realigns the view to the start of column 0.
                         If Me.FirstDisplayedScrollingColumnIndex = 0 AndAlso Me.ColumnCount > 1 AndAlso Me.ScrollPosition > 0 Then
@@ -74,7 +74,7 @@ Partial Public Class Grid
 
                         scrolled = True
                     End If
-                    If e.X >= Me.PointToScreen(New Point(Me.Location.X + Me.Width, Me.Location.Y + Me.Height)).X - 20 AndAlso Me.FirstDisplayedScrollingColumnIndex < Me.ColumnCount - 1 AndAlso clientPoint.X > Me._autoScrollPoint.X Then
+                    If e.X >= Me.PointToScreen(New Point(Me.Width, Me.Height)).X - 20 AndAlso Me.FirstDisplayedScrollingColumnIndex < Me.ColumnCount - 1 AndAlso clientPoint.X > Me._autoScrollPoint.X Then
                         Me.FirstDisplayedScrollingColumnIndex = Me.FirstDisplayedScrollingColumnIndex + 1
                         scrolled = True
                     End If
@@ -89,19 +89,19 @@ Partial Public Class Grid
             ' without moving the mouse.
             If Me._autoScrollPoint.X > 0 AndAlso Me._autoScrollPoint.Y > 0 Then
                 If Me.GetSelectedColumns().Count = 0 Then
-                    If e.Y <= Me.PointToScreen(New Point(Me.Location.X, Me.Location.Y)).Y + Me.Columns(0).HeaderCell.Size.Height AndAlso Me.FirstDisplayedScrollingRowIndex > 0 AndAlso clientPoint.Y < Me._autoScrollPoint.Y Then
+                    If e.Y <= Me.PointToScreen(New Point(0, 0)).Y + Me.Columns(0).HeaderCell.Size.Height AndAlso Me.FirstDisplayedScrollingRowIndex > 0 AndAlso clientPoint.Y < Me._autoScrollPoint.Y Then
                         scrolled = True
                     End If
-                    If e.Y >= Me.PointToScreen(New Point(Me.Location.X + Me.Width, Me.Location.Y + Me.Height)).Y - 20 AndAlso Me.FirstDisplayedScrollingRowIndex < Me.RowCount - 1 AndAlso clientPoint.Y > Me._autoScrollPoint.Y Then
+                    If e.Y >= Me.PointToScreen(New Point(Me.Width, Me.Height)).Y - 20 AndAlso Me.FirstDisplayedScrollingRowIndex < Me.RowCount - 1 AndAlso clientPoint.Y > Me._autoScrollPoint.Y Then
                         scrolled = True
                     End If
                 End If
 
                 If Me.GetSelectedRows().Count = 0 Then
-                    If e.X <= Me.PointToScreen(New Point(Me.Location.X, Me.Location.Y)).X + Me.Rows(0).HeaderCell.Size.Width AndAlso Me.FirstDisplayedScrollingColumnIndex > 0 AndAlso clientPoint.X < Me._autoScrollPoint.X Then
+                    If e.X <= Me.PointToScreen(New Point(0, 0)).X + Me.Rows(0).HeaderCell.Size.Width AndAlso Me.FirstDisplayedScrollingColumnIndex > 0 AndAlso clientPoint.X < Me._autoScrollPoint.X Then
                         scrolled = True
                     End If
-                    If e.X >= Me.PointToScreen(New Point(Me.Location.X + Me.Width, Me.Location.Y + Me.Height)).X - 20 AndAlso Me.FirstDisplayedScrollingColumnIndex < Me.ColumnCount - 1 AndAlso clientPoint.X > Me._autoScrollPoint.X Then
+                    If e.X >= Me.PointToScreen(New Point(Me.Width, Me.Height)).X - 20 AndAlso Me.FirstDisplayedScrollingColumnIndex < Me.ColumnCount - 1 AndAlso clientPoint.X > Me._autoScrollPoint.X Then
                         scrolled = True
                     End If
                 End If
