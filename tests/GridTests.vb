@@ -96,6 +96,14 @@ Public Class GridTests
         Assert.Equal(",,r0,r1", String.Join(",", Enumerable.Range(0, 4).Select(Function(r) AttributeType.GetAttributeValue(grid.GetRow(r).Attributes, "class"))))
     End Sub
 
+    ' A cell whose value was never set takes the tag added to it as its content.
+    <Fact>
+    Public Sub AddTag_OnANewCell_StoresTheContent()
+        Dim cell As New CustomDataGridViewCell()
+        cell.AddTag(" <GEN:Label Name=""a""/> ")
+        Assert.Equal("<GEN:Label Name=""a""/>", cell.Value)
+    End Sub
+
     <Fact>
     Public Sub GetColumns_KeepsOnlyColumnsInTheGrid()
         Dim grid As Grid = NewGrid(Layout("Button", {Cell("a")}))

@@ -457,12 +457,12 @@ Public Class CustomDataGridViewCell
     ''' </summary>
     Public Sub AddTag(ByVal contentToInsert As String)
         contentToInsert = contentToInsert.Trim()
-        If Me.Value.ToString <> "" Then
+        If Not Me.Value Is Nothing AndAlso Me.Value.ToString <> "" Then
             If Not Me.Value.ToString.Trim(" "c).EndsWith(vbCrLf) Then
                 contentToInsert = " " & vbCrLf & contentToInsert
             End If
         End If
-        Me.Value = Me.Value.ToString + contentToInsert
+        Me.Value = Me.Value & contentToInsert
     End Sub
     Public Sub SetColumnControl(ByVal colCtrl As ColumnControl)
         SetAttributes(colCtrl.CellAttributes, False, False)
