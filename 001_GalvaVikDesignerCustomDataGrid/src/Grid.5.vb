@@ -70,8 +70,8 @@ Partial Public Class Grid
                         tmpGridCol.Width = wid(i)
                         listOfGridCol(i) = tmpGridCol
                     Next
+                    Columns.AddRange(listOfGridCol)
                 End If
-                Columns.AddRange(listOfGridCol)
             End If
         End If
 
