@@ -38,6 +38,7 @@ Public Class ContextMenuProperty
     Public Sub New(ByVal datagrid As CustomDataGridView)
 
         Dim selectedcells As ArrayList = datagrid.GetSelectedCells()
+        Dim hasSelectedTags As Boolean = False
 
         ' With no selected cells this loop does nothing, and the defaults above stay in place.
         For Each SelectedCell As CustomDataGridViewCell In selectedcells
@@ -71,8 +72,10 @@ Public Class ContextMenuProperty
             End If
 
             ' This runs after the merge and tab checks for the same cell, so a cell with
-            ' selected tags turns those items off again for that pass.
+            ' selected tags turns those items off again for that pass; after the loop they are
+            ' turned off once more, so a later cell cannot turn them back on.
             If SelectedCell.HasSelectedTags = True Then
+                hasSelectedTags = True
                 ' cannot insert tab because it can only be inserted along the boundaries
                 ' of a "top" or "bottom" but NOT "header".
                 _insertTabEnabled = False
@@ -90,6 +93,11 @@ Public Class ContextMenuProperty
                 _removeTabEnabled = False
             End If
         Next
+        If hasSelectedTags Then
+            _removeTabEnabled = False
+            _mergeEnabled = False
+            _unmergeEnabled = False
+        End If
 
         ' rename context menu item only applies to tags
 
