@@ -19,8 +19,8 @@ Public Class CellMenu
     End Sub
 
     ''' <summary>
-    ''' Split needs a selected cell lying inside an area owned by another cell. Merge needs at least
-    ''' two distinct selected cells.
+    ''' Split needs a selected cell lying inside an area owned by another cell. Merge needs selected
+    ''' cells of at least two distinct areas.
     ''' </summary>
     Protected Overrides Sub ResetMergeMIGroupItem()
         Dim cells As ArrayList
@@ -42,13 +42,13 @@ Public Class CellMenu
                 unmergeMI.Enabled = True
             End If
 
-            If Not spannedCells.Contains(cell) Then
-                spannedCells.Add(cell)
+            If Not spannedCells.Contains(cell.SpannedBy) Then
+                spannedCells.Add(cell.SpannedBy)
             End If
 
 
         Next
-        ' An empty selection, or a single cell, leaves merge disabled.
+        ' An empty selection, or a single cell or area, leaves merge disabled.
         mergeMI.Enabled = spannedCells.Count > 1 AndAlso cells.Count <> 0
     End Sub
 
