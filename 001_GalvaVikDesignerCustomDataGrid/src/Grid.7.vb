@@ -585,10 +585,11 @@ Partial Public Class Grid
         ' Rows are grouped into sections that are split at section header rows. A section's
         ' rows are kept only if one of its cells has a value. Header rows themselves are never
         ' emitted.
+        skip = True
         For i = 0 To latestRow
             layoutRow = Me.GetRow(i)
-            ' skip enters this loop with the value left by the trimming scans, so it decides
-            ' whether the rows before the first header are kept.
+            ' skip enters this loop True, so the rows before the first header are kept only if
+            ' one of their cells has a value, as a section's are.
             If layoutRow.IsSectionHeader Then
                 '
                 ' Add all the valid rows to the finalResultRow arraylist
