@@ -648,6 +648,7 @@ Public Class CustomDataGridViewCell
                     textPath.AddLine(New Point(cellBounds.X, cellBounds.Y + 6), New Point(cellBounds.X + 6, cellBounds.Y))
                     textPath.AddLine(New Point(cellBounds.X + 6, cellBounds.Y), New Point(cellBounds.X, cellBounds.Y))
                     graphics.FillPath(Brushes.LawnGreen, textPath)
+                    textPath.Dispose()
                 End If
             End If
         End If

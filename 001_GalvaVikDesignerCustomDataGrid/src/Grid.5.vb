@@ -170,6 +170,7 @@ Partial Public Class Grid
                         ' grid's Font is.
                         cellFont = New Font("Microsoft Sans Serif", 8.25!, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
                         textWidth = Convert.ToInt32(Graphic.MeasureString(t.Identifier, cellFont).Width)
+                        cellFont.Dispose()
                         If tmpWid < textWidth Then
                             tmpWid = textWidth
                         End If

@@ -707,6 +707,7 @@ Public Class GridCell
                     gp.AddLine(New Point(cellBounds.X, cellBounds.Y + 6), New Point(cellBounds.X + 6, cellBounds.Y))
                     gp.AddLine(New Point(cellBounds.X + 6, cellBounds.Y), New Point(cellBounds.X, cellBounds.Y))
                     graphics.FillPath(Brushes.LawnGreen, gp)
+                    gp.Dispose()
                 End If
             End If
         End If
@@ -815,6 +816,7 @@ Public Class GridCell
         If drawBorderR Then
             graphics.DrawLine(borderStyle, CSng(cellBounds.X + cellBounds.Width - 1), CSng(cellBounds.Y), CSng(cellBounds.X + cellBounds.Width - 1), CSng(cellBounds.Y + cellBounds.Height))
         End If
+        borderStyle.Dispose()
     End Sub
 
     Protected Overrides Function SetValue(ByVal rowIndex As Integer, ByVal value As Object) As Boolean

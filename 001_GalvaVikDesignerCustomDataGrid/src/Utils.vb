@@ -411,7 +411,9 @@ Public Class Utils
                     Exit For
                 End If
             Next x
+            graph.Dispose()
         End If
+        bitmap.Dispose()
         Return old_w
     End Function
 
