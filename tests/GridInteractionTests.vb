@@ -117,6 +117,13 @@ Public Class GridInteractionTests
             Assert.Equal(grid.GetCell(3, 0).StringValue, text.Text)
             Assert.Equal(3, positions.Last().SelectedRow)
 
+            ' A press on the last pixel row of a three-line cell's text picks its last tag.
+            grid.GetCell(4, 1).StringValue = "<GEN:FieldValue Name=""V5""/> <GEN:FieldValue Name=""V7""/> <GEN:FieldValue Name=""V8""/>"
+            grid.Refresh()
+            Dim h As Integer = grid.GetCell(4, 1).ContentBounds.Height
+            Click(grid, MouseButtons.Left, At(grid, 4, 1, (h - 1) / h))
+            Assert.Equal("V8", grid.GetSelectedTag().Identifier)
+
             ' The covered part of the merged area selects it without a tag; Up skips the header.
             Click(grid, MouseButtons.Left, At(grid, 4, 0))
             Assert.Null(grid.GetSelectedTag())
@@ -155,6 +162,12 @@ Public Class GridInteractionTests
             ' Tab and Enter reach OnKeyDown, as Windows gives them to it.
             Assert.True(CBool(GetType(Grid).GetMethod("IsInputKey", Flags).Invoke(grid, New Object() {Keys.Shift Or Keys.Tab})))
             Assert.True(CBool(GetType(Grid).GetMethod("IsInputKey", Flags).Invoke(grid, New Object() {Keys.Enter})))
+
+            ' Ctrl+Home's cell, the first under a section header, is none once every section has
+            ' lost its rows.
+            Assert.Same(grid.GetCell(1, 0), grid.GetFirstCellInGrid())
+            grid.RemoveRows(New ArrayList(grid.Rows.Cast(Of GridRow)().Where(Function(r) Not r.IsSectionHeader).ToList()), False, True)
+            Assert.Null(grid.GetFirstCellInGrid())
         End Using
     End Sub
 
@@ -243,6 +256,16 @@ Public Class GridInteractionTests
             Choose(grid, At(grid, 2, -1), "sectionHeaderMenu", "Insert Row")
             Assert.False(grid.GetRow(3).IsSectionHeader)
             Assert.Equal({"V1", "V2"}, grid.GetCell(4, 0).FormattedValueArray())
+            ' The header stays current, and the cell editor empty and read-only.
+            Assert.True(ProgramTests.CellTextOf(editor).ReadOnly)
+
+            ' Insert Row Below after a right press on a column header, where no row is selected,
+            ' inserts none.
+            rows = grid.RowCount
+            Click(grid, MouseButtons.Right, At(grid, -1, 1))
+            DirectCast(Field(grid, "columnHeaderMenu"), ContextMenuStrip).Close()
+            grid.insertRowBelowMI_Click(Nothing, EventArgs.Empty)
+            Assert.Equal(rows, grid.RowCount)
         End Using
     End Sub
 
@@ -287,6 +310,11 @@ Public Class GridInteractionTests
             Assert.Equal({"L1", "L2"}, removedTags.OrderBy(Function(t) t).ToArray())
             Choose(grid, At(grid, 3, 2), "cellMenu", "Delete")
             Assert.Equal({"", "V4"}, {grid.GetCell(3, 2).StringValue, removedTags.Last()})
+            ' A merged cell cleared (Edit > Delete) keeps its id on the cell that owned it alone.
+            grid.GetCell(3, 0).SetAttributes(AttributeType.AddOrUpdateAttribute(grid.GetCell(3, 0).Attributes, "id", "c1"), False)
+            grid.SetSpannedCellSelected(0, 3, 1, 1)
+            grid.deleteMI_Click(Nothing, EventArgs.Empty)
+            Assert.Equal({"c1", ""}, {AttributeType.GetAttributeValue(grid.GetCell(3, 0).Attributes, "id"), AttributeType.GetAttributeValue(grid.GetCell(4, 0).Attributes, "id")})
             Choose(grid, At(grid, -1, 2), "columnHeaderMenu", "Delete")
             Assert.Equal("", grid.GetCell(4, 2).StringValue)
         End Using

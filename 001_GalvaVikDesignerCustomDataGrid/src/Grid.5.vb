@@ -70,8 +70,8 @@ Partial Public Class Grid
                         tmpGridCol.Width = wid(i)
                         listOfGridCol(i) = tmpGridCol
                     Next
+                    Columns.AddRange(listOfGridCol)
                 End If
-                Columns.AddRange(listOfGridCol)
             End If
         End If
 
@@ -170,6 +170,7 @@ Partial Public Class Grid
                         ' grid's Font is.
                         cellFont = New Font("Microsoft Sans Serif", 8.25!, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
                         textWidth = Convert.ToInt32(Graphic.MeasureString(t.Identifier, cellFont).Width)
+                        cellFont.Dispose()
                         If tmpWid < textWidth Then
                             tmpWid = textWidth
                         End If
@@ -512,7 +513,7 @@ Partial Public Class Grid
         Dim row As Integer
         For row = 0 To Rows.Count - 1
             If GetRow(row).IsSectionHeader Then
-                If Not GetRow(row + 1).IsSectionHeader Then
+                If GetRow(row + 1) IsNot Nothing AndAlso Not GetRow(row + 1).IsSectionHeader Then
                     Return GetCell(row + 1, 0)
                 End If
             End If

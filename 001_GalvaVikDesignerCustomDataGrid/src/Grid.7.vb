@@ -179,7 +179,7 @@ Partial Public Class Grid
             Return 0
         End If
         ' Determine the line distance
-        alignTo = contentRect.Height \ buffer.Length
+        alignTo = Math.Max(contentRect.Height \ buffer.Length, 1)
 
         ' A cell covered by another cell's merge always inserts after the root's last line.
         If cell.SpannedBy IsNot cell Then
@@ -204,6 +204,11 @@ Partial Public Class Grid
 
         If insertIndex < 0 Then
             insertIndex = 0
+        End If
+        ' Rounding the last pixels of a height that is no multiple of the line count can pass the
+        ' last line.
+        If insertIndex > buffer.Length Then
+            insertIndex = buffer.Length
         End If
 
         ' A click to the right of the text of the line above or below the gap appends after
@@ -580,10 +585,11 @@ Partial Public Class Grid
         ' Rows are grouped into sections that are split at section header rows. A section's
         ' rows are kept only if one of its cells has a value. Header rows themselves are never
         ' emitted.
+        skip = True
         For i = 0 To latestRow
             layoutRow = Me.GetRow(i)
-            ' skip enters this loop with the value left by the trimming scans, so it decides
-            ' whether the rows before the first header are kept.
+            ' skip enters this loop True, so the rows before the first header are kept only if
+            ' one of their cells has a value, as a section's are.
             If layoutRow.IsSectionHeader Then
                 '
                 ' Add all the valid rows to the finalResultRow arraylist
