@@ -31,8 +31,8 @@ Public Structure GridLayout
     Private Function GetDefaultSelectedColumnIndex(ByVal sections() As LayoutSection) As Integer
 
         ' Sentinel meaning that no tagged cell was found. The method then reports column 0.
-        Const invalidColumnCount As Integer = 999999
-        Dim selectedColumnIndex As Integer = invalidColumnCount
+        Const invalidColumnIndex As Integer = 999999
+        Dim selectedColumnIndex As Integer = invalidColumnIndex
 
         Dim section As LayoutSection
         ' Null sections, sections without layouts or rows, and rows without cells all leave
@@ -91,7 +91,7 @@ Public Structure GridLayout
 
         End If
 
-        If selectedColumnIndex = invalidColumnCount Then
+        If selectedColumnIndex = invalidColumnIndex Then
             Return 0
         End If
 

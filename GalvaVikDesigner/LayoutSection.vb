@@ -90,15 +90,13 @@ Public Structure LayoutSection
     Public Function GetClonedDefaultAttributes() As AttributeType()
         Dim colControl As New ColumnControl()
         colControl.CellAttributes = _defaultAttributes
-        Dim defaultAttributes As AttributeType() = colControl.ClonnedAttributes()
-        Return defaultAttributes
+        Return colControl.ClonnedAttributes()
     End Function
 
     Public Function GetClonedDefaultRowAttributes() As AttributeType()
         Dim row As New RowControl
         row.RowAttributes = _defaultRowAttributes
-        Dim defaultRowAttributes() As AttributeType = row.ClonnedAttributes
-        Return defaultRowAttributes
+        Return row.ClonnedAttributes
     End Function
 
     Public ReadOnly Property SectionHeaderDisplayName() As String
