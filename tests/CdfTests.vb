@@ -5,7 +5,7 @@ Imports GalvaVik.Designer.Cdf
 Imports Xunit
 
 ''' <summary>
-''' Part 004 (component definitions). Files are written to a temp folder.
+''' Component definitions. Files are written to a temp folder.
 ''' </summary>
 Public Class CdfTests
     Implements IDisposable

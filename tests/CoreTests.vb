@@ -6,7 +6,7 @@ Imports System.Xml
 Imports Xunit
 
 ''' <summary>
-''' Part 002 (designer core). Files are written to temp folders; the repo's Designer.config and
+''' The designer's settings, themes, application options and utilities. Files are written to temp folders; the repo's Designer.config and
 ''' Kilimanjaro Defaults.xml are put back as they were after each test.
 ''' </summary>
 Public Class CoreTests
@@ -49,7 +49,7 @@ Public Class CoreTests
         Return Directory.CreateDirectory(Path.Combine(_tmp, name)).FullName
     End Function
 
-    ' Job 1: a missing Designer.config gives defaults; setters save at once (creating the file) and
+    ' A missing Designer.config gives defaults; setters save at once (creating the file) and
     ' a fresh instance reads them back; the recent-applications list.
     <Fact>
     Public Sub Preferences_SaveReload_AndRecentApplications()
@@ -80,7 +80,7 @@ Public Class CoreTests
         Assert.Equal(a, ds.DefaultDeploymentFolder)
     End Sub
 
-    ' Slips: EditRecordRow* were reloaded from the ShowRecordRow* keys; the two PanelHeading setters kept True.
+    ' EditRecordRow* reload from their own keys, not the ShowRecordRow* ones; the two PanelHeading setters keep False.
     <Fact>
     Public Sub Preferences_EditRecordRowAndPanelHeadings_KeepTheirValues()
         Dim ds As DesignerSettings = DesignerSettings.Current
@@ -93,7 +93,7 @@ Public Class CoreTests
         Assert.False(DesignerSettings.Current.EditRecordRowEdit)
     End Sub
 
-    ' Job 2: themes of the shipped Design Themes folder, editions from HashData, thumbnails.
+    ' Themes of the shipped Design Themes folder, editions from HashData, thumbnails.
     <Fact>
     Public Sub Themes_AreListedWithEditionAndThumbnail()
         Assert.Contains("Kilimanjaro", SharedUtils.GetAvailableThemeNames())
@@ -113,7 +113,7 @@ Public Class CoreTests
         Assert.True(File.Exists(SharedUtils.GetNoImageSmallThumbnailPath()))
     End Sub
 
-    ' Job 3: a theme's Defaults.xml is read and written.
+    ' A theme's Defaults.xml is read and written.
     <Fact>
     Public Sub ThemeDefaults_ReadAndWrite()
         Dim ts As ThemeSettings = ThemeSettings.Current
@@ -130,7 +130,7 @@ Public Class CoreTests
         Assert.Equal("Table Panels\Table Panel.html", ts.EditTable("Kilimanjaro"))
     End Sub
 
-    ' Job 4: AppInfo.xml of an application folder: create, typed values, set, copy, remove, save, reload.
+    ' AppInfo.xml of an application folder: create, typed values, set, copy, remove, save, reload.
     <Fact>
     Public Sub AppOptions_CreateSetCopyRemoveSave()
         Dim app As String = NewDir("App")
@@ -159,7 +159,7 @@ Public Class CoreTests
         Assert.Equal(SharedUtils.GetVersion(), ais.GetVersionAsVersion())
     End Sub
 
-    ' Slip: a "Design Theme Default" option whose theme has no such key gave Nothing.
+    ' A "Design Theme Default" option whose theme has no such key keeps its own value, not Nothing.
     <Fact>
     Public Sub AppOptions_DesignThemeDefault_UsesThemeValueOnlyWhenThemeHasOne()
         Dim ais As AppInfoSettings = AppInfoSettings.CreateApplicationSettings()
@@ -169,7 +169,7 @@ Public Class CoreTests
         Assert.Equal("Design Theme Default", ais.GetOptionValue("HeaderStyle"))
     End Sub
 
-    ' Job 5: paths, and cached files that see new content after a write or a change on disk.
+    ' Paths, and cached files that see new content after a write or a change on disk.
     <Fact>
     Public Sub PathsAndCachedFiles()
         Dim root As String = SharedUtils.GetCodePath()
@@ -197,7 +197,7 @@ Public Class CoreTests
         Assert.Equal("<b />", File.ReadAllText(Path.Combine(_tmp, "x", "b.xml")))
     End Sub
 
-    ' Job 6: product facts.
+    ' Product facts.
     <Fact>
     Public Sub ProductFacts()
         Dim v As Version = GetType(SharedUtils).Assembly.GetName().Version
@@ -214,7 +214,7 @@ Public Class CoreTests
         Assert.False(SharedUtils.IsParentAndChild(btn, outer))
     End Sub
 
-    ' Job 6 / slip: the right-to-left check found no style sheet on a "/" file system.
+    ' The right-to-left check finds the style sheet on a "/" file system too.
     <Fact>
     Public Sub RightToLeft_ReadsTheStyleSheetOfTheAppVersion()
         Dim app As String = NewDir("Rtl")
@@ -225,7 +225,7 @@ Public Class CoreTests
         Assert.False(SharedUtils.IsAppThemeRightToLeft(app, New Version(6, 0)))
     End Sub
 
-    ' Job 7: application-wide named values (no web context: memory).
+    ' Application-wide named values (no web context: memory).
     <Fact>
     Public Sub ApplicationState_KeepsNamedValues()
         Assert.NotNull(ApplicationState.Instance)

@@ -9,7 +9,7 @@ Imports GalvaVik.Designer.CustomDataGrid
 Imports Xunit
 
 ''' <summary>
-''' Part 001: the grid's mouse, menus, keyboard and cell editor, run in the program on a layout
+''' The grid's mouse, menus, keyboard and cell editor, run in the program on a layout
 ''' file and driven through the grid's own mouse and key methods and its menus' items. Grid rows:
 ''' 0 header, 1 L1 (colspan 2) and L2, 2 header, 3 V1+V2 (rowspan 2), V3 and V4 (class
 ''' v4), row id r1, 4 V5 and V6, then empty rows.
@@ -95,7 +95,7 @@ Public Class GridInteractionTests
         Return AttributeType.GetAttributeValue(cell.Attributes, "style")
     End Function
 
-    ' Job 1: the mouse picks a cell's merged area and the tag under it, row and column headers
+    ' The mouse picks a cell's merged area and the tag under it, row and column headers
     ' pick rows and columns, a section header nothing; the keys move on, past section headers; the
     ' cell editor shows the current cell and CellSelectionChanged follows it; Down at the bottom
     ' grows the grid. A press inside a selection of several cells keeps it for a drag and the
@@ -171,7 +171,7 @@ Public Class GridInteractionTests
         End Using
     End Sub
 
-    ' Job 2: an edit in the cell editor goes into the cell at the next press on the grid, even on
+    ' An edit in the cell editor goes into the cell at the next press on the grid, even on
     ' the same cell; the cell shows the new tag and LayoutChanged carries it.
     <Fact>
     Public Sub CellEditorEdit_IsCommittedAtTheNextPress()
@@ -188,7 +188,7 @@ Public Class GridInteractionTests
         End Using
     End Sub
 
-    ' Job 3: merge needs two distinct selected cells, split a cell in another's area; rows and
+    ' Merge needs two distinct selected cells, split a cell in another's area; rows and
     ' columns merge and split from their header menus.
     <Fact>
     Public Sub MenusMergeAndSplit_CellsRowsAndColumns()
@@ -217,7 +217,7 @@ Public Class GridInteractionTests
         End Using
     End Sub
 
-    ' Job 4: rows and columns inserted from the menus copy the attributes next to them (a copied
+    ' Rows and columns inserted from the menus copy the attributes next to them (a copied
     ' id comes new from the program) and keep spans whole; removing reports the ids and tags; a
     ' section header's menu inserts a row under it.
     <Fact>
@@ -269,7 +269,7 @@ Public Class GridInteractionTests
         End Using
     End Sub
 
-    ' Job 5: alignment from the cell, column and row header menus rewrites the style of the span
+    ' Alignment from the cell, column and row header menus rewrites the style of the span
     ' owners, and the menu shows the common alignment checked.
     <Fact>
     Public Sub MenusAlign_SetTheStyle_AndCheckTheCommonAlignment()
@@ -292,7 +292,7 @@ Public Class GridInteractionTests
         End Using
     End Sub
 
-    ' Job 6: Delete is offered for whole rows or columns and for cells holding text (not for rows
+    ' Delete is offered for whole rows or columns and for cells holding text (not for rows
     ' a merged area leaves, nor for empty ones) and clears them, reporting their tags.
     <Fact>
     Public Sub MenusDelete_WholeRowsOrColumnsAndCellsWithText()

@@ -4,7 +4,7 @@ Imports GalvaVik.Designer.CustomDataGrid
 Imports Xunit
 
 ''' <summary>
-''' Part 001: the layout manager and the Grid, on a form shown under Xvfb.
+''' The layout manager and the Grid, on a form shown under Xvfb.
 ''' </summary>
 Public Class GridTests
     Implements IDisposable
@@ -74,7 +74,7 @@ Public Class GridTests
         Assert.Equal("Header:Field1Label / Repeater:Field1", String.Join(" / ", proto.Row.Select(Function(r) r.Section.ToString() & ":" & r.Cell(0).Value.Split(""""c)(1))))
     End Sub
 
-    ' Job 2 (get the edited layout back): what was loaded comes back, sections, spans and
+    ' The edited layout comes back: what was loaded, sections, spans and
     ' attributes included, without the empty section and the padding.
     <Fact>
     Public Sub GetDataLayout_GivesBackTheLoadedLayout()
@@ -85,7 +85,7 @@ Public Class GridTests
         Assert.Equal(Dump(grid.LayoutManager.DataLayout), Dump(grid.GetDataLayout()))
     End Sub
 
-    ' Slips of issue "Part 001": CopyRows gives each of its rowCount target rows its source row's
+    ' CopyRows gives each of its rowCount target rows its source row's
     ' attributes; GetColumns and GetRows keep each index inside the grid.
     <Fact>
     Public Sub CopyRows_GivesEveryTargetRowItsSourceRowAttributes()
