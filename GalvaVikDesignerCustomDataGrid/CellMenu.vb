@@ -158,7 +158,7 @@ Public Class CellMenu
         ' Rename is only possible when a tag sits under the context menu.
         renameMI.Enabled = Not _grid.GetTagForContextMenu Is Nothing
 
-        Dim byAddInsertTabMI As Boolean
+        Dim loneBlankCellSelected As Boolean
 
         Dim cells As ArrayList
         Dim cell As GridCell
@@ -185,10 +185,10 @@ Public Class CellMenu
 
         ' AndAlso short-circuits, so cells(0) is read only when IsOnlyOneCellSelected is True. A
         ' lone blank cell also allows insert tab.
-        byAddInsertTabMI = _grid.IsOnlyOneCellSelected AndAlso _
+        loneBlankCellSelected = _grid.IsOnlyOneCellSelected AndAlso _
             CType(cells(0), GridCell).StringValue.Trim = ""
 
-        If byAddInsertTabMI Then
+        If loneBlankCellSelected Then
             insertTabMI.Enabled = True
         End If
 

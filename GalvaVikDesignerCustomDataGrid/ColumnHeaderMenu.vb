@@ -70,12 +70,12 @@ Public Class ColumnHeaderMenu
             ' Object with a -1 sentinel, so the comparisons below are late-bound. This assumes no
             ' real RowIndex is -1.
             Dim rowIndex As Object
-            Dim leftColumn As GridColumn
+            Dim selectedColumn As GridColumn
 
-            Dim segmentCellEnable, anyChildCellSameSpannedCell As Boolean
+            Dim segmentCellEnable, anyCellSpannedByOther As Boolean
 
             segmentCellEnable = True
-            anyChildCellSameSpannedCell = False
+            anyCellSpannedByOther = False
 
             For Each row In _grid.Rows
 
@@ -105,7 +105,7 @@ Public Class ColumnHeaderMenu
                     ' the columns are already merged across every row, the owner is always the
                     ' same and merge stays off.
                     If Not topLeftCell Is cell.SpannedBy Then
-                        anyChildCellSameSpannedCell = True
+                        anyCellSpannedByOther = True
                     End If
 
                 Next column
@@ -118,24 +118,24 @@ Public Class ColumnHeaderMenu
             ' Count > 1, so first and last differ. Edge columns count only merges pointing into
             ' the selection; merges reaching outside it are ignored. Middle columns count either
             ' direction.
-            For Each leftColumn In columns
-                If columns.IndexOf(leftColumn) = 0 Then
-                    If leftColumn.HasCellMergeToRight Then
+            For Each selectedColumn In columns
+                If columns.IndexOf(selectedColumn) = 0 Then
+                    If selectedColumn.HasCellMergeToRight Then
                         enableUnMerge = True
                     End If
 
-                ElseIf columns.IndexOf(leftColumn) = columns.Count - 1 Then
-                    If leftColumn.HasCellMergeToLeft Then
+                ElseIf columns.IndexOf(selectedColumn) = columns.Count - 1 Then
+                    If selectedColumn.HasCellMergeToLeft Then
                         enableUnMerge = True
                     End If
-                ElseIf leftColumn.HasCellMergeToLeft OrElse leftColumn.HasCellMergeToRight Then
+                ElseIf selectedColumn.HasCellMergeToLeft OrElse selectedColumn.HasCellMergeToRight Then
                     enableUnMerge = True
                 End If
 
-            Next leftColumn
+            Next selectedColumn
 
             If segmentCellEnable Then
-                If anyChildCellSameSpannedCell Then
+                If anyCellSpannedByOther Then
                     mergeMI.Enabled = True
                 End If
             End If

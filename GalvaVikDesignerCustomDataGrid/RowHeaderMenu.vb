@@ -64,12 +64,12 @@ Public Class RowHeaderMenu
             ' Object with a -1 sentinel, so the comparisons are late-bound. This assumes no real
             ' ColumnIndex is -1.
             Dim columnIndex As Object
-            Dim topRow As GridRow
+            Dim selectedRow As GridRow
 
-            Dim segmentCellEnable, anyChildCellSameSpannedCell As Boolean
+            Dim segmentCellEnable, anyCellSpannedByOther As Boolean
 
             segmentCellEnable = True
-            anyChildCellSameSpannedCell = False
+            anyCellSpannedByOther = False
 
 
             For Each column In _grid.Columns
@@ -97,7 +97,7 @@ Public Class RowHeaderMenu
                     ' Different owners in one column mean the rows are not yet merged there. This
                     ' is what makes merge available.
                     If Not topLeftCell Is cell.SpannedBy Then
-                        anyChildCellSameSpannedCell = True
+                        anyCellSpannedByOther = True
                     End If
 
                 Next
@@ -109,24 +109,24 @@ Public Class RowHeaderMenu
             Dim enableUnMerge As Boolean = False
             ' The top row counts only merges downward and the bottom row only upward. Merges
             ' leaving the selection at its edges do not enable split.
-            For Each topRow In rows
-                If rows.IndexOf(topRow) = 0 Then
-                    If topRow.HasCellMergeToBottom Then
+            For Each selectedRow In rows
+                If rows.IndexOf(selectedRow) = 0 Then
+                    If selectedRow.HasCellMergeToBottom Then
                         enableUnMerge = True
                     End If
 
-                ElseIf rows.IndexOf(topRow) = rows.Count - 1 Then
-                    If topRow.HasCellMergeToTop Then
+                ElseIf rows.IndexOf(selectedRow) = rows.Count - 1 Then
+                    If selectedRow.HasCellMergeToTop Then
                         enableUnMerge = True
                     End If
-                ElseIf topRow.HasCellMergeToBottom OrElse topRow.HasCellMergeToTop Then
+                ElseIf selectedRow.HasCellMergeToBottom OrElse selectedRow.HasCellMergeToTop Then
                     enableUnMerge = True
                 End If
 
-            Next topRow
+            Next selectedRow
 
             If segmentCellEnable Then
-                If anyChildCellSameSpannedCell Then
+                If anyCellSpannedByOther Then
                     mergeMI.Enabled = True
                 End If
             End If
