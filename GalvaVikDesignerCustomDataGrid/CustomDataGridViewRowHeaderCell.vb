@@ -52,9 +52,7 @@ Public Class CustomDataGridViewRowHeaderCell
         paintParts = DataGridViewPaintParts.Background
         MyBase.Paint(graphics, clipBounds, cellBounds, rowIndex, cellState, _
              value, formattedValue, errorText, cellStyle, advancedBorderStyle, paintParts)
-        Dim h As Single = ContentBounds.Height
         If Not formattedValue Is Nothing AndAlso formattedValue.ToString <> "" Then
-            Dim w As Single = graphics.MeasureString(formattedValue.ToString(), Font).Width
             graphics.DrawString(formattedValue.ToString(), Font, Brushes.Black, _
                                     cellBounds.X + 8, cellBounds.Y + 8)
         End If

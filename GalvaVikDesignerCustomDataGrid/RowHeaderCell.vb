@@ -109,40 +109,34 @@ Public Class RowHeaderCell
         ' so the border ends up on top of the text.
         MyBase.Paint(graphics, clipBounds, cellBounds, rowIndex, cellState, value, formattedValue, _
                      errorText, cellStyle, advancedBorderStyle, DataGridViewPaintParts.Background)
-        Dim textHeight As Single = Convert.ToSingle(Me.ContentBounds.Height)
-
-        Dim CtrlTextBrush As Brush
-        Dim CtrlTextWidth As Single
 
         If formattedValue IsNot Nothing AndAlso formattedValue.ToString() <> "" Then
-            CtrlTextWidth = graphics.MeasureString(formattedValue.ToString(), Font).Width
-            CtrlTextBrush = Brushes.Black
             ' Text is placed 8 pixels in from the top-left corner of the cell.
-            graphics.DrawString(formattedValue.ToString(), Font, CtrlTextBrush, cellBounds.X + 8, cellBounds.Y + 8)
+            graphics.DrawString(formattedValue.ToString(), Font, Brushes.Black, cellBounds.X + 8, cellBounds.Y + 8)
         End If
 
         MyBase.Paint(graphics, clipBounds, cellBounds, rowIndex, cellState, value, formattedValue, errorText, cellStyle, advancedBorderStyle, DataGridViewPaintParts.Border)
 
-        Dim below As Boolean = False
-        Dim above As Boolean = False
+        Dim drawTopLine As Boolean = False
+        Dim drawBottomLine As Boolean = False
 
         ' Draw a drag and drop indicator, if needed
         If Grid.DragDropRowInfo IsNot Nothing AndAlso Grid.DragDropRowInfo.RowIndexToDrop = Me.RowIndex Then
-            below = True
+            drawTopLine = True
         End If
 
         If Grid.DragDropRowInfo IsNot Nothing AndAlso Grid.DragDropRowInfo.RowIndexToDrop = Me.RowIndex + 1 Then
-            above = True
+            drawBottomLine = True
         End If
 
         Dim pen As New Pen(Color.Black, 2)
 
-        If below Then
+        If drawTopLine Then
             ' A 1-pixel offset keeps the 2-pixel line inside the cell bounds.
             graphics.DrawLine(pen, Convert.ToSingle(cellBounds.X), Convert.ToSingle(cellBounds.Y + 1), Convert.ToSingle(cellBounds.X + cellBounds.Width), Convert.ToSingle(cellBounds.Y + 1))
         End If
 
-        If above Then
+        If drawBottomLine Then
             graphics.DrawLine(pen, Convert.ToSingle(cellBounds.X), Convert.ToSingle(cellBounds.Y + cellBounds.Height - 1), Convert.ToSingle(cellBounds.X + cellBounds.Width), Convert.ToSingle(cellBounds.Y + cellBounds.Height - 1))
         End If
         pen.Dispose()
