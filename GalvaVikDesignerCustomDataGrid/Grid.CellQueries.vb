@@ -413,7 +413,7 @@ Partial Public Class Grid
             ' Cells of every selected row are gathered in row order, so a tag can appear more than
             ' once if a cell is reached through several rows.
             For Each cell As GridCell In row.GetCells
-                tags.AddRange(cell.TagsWithIndentifiers)
+                tags.AddRange(cell.TagsWithIdentifiers)
             Next
         Next
         Return tags
@@ -423,7 +423,7 @@ Partial Public Class Grid
         Dim tags As ArrayList = New ArrayList
         For Each column As GridColumn In GetSelectedColumns()
             For Each cell As GridCell In column.GetCells
-                tags.AddRange(cell.TagsWithIndentifiers)
+                tags.AddRange(cell.TagsWithIdentifiers)
             Next
         Next
         Return tags
@@ -432,7 +432,7 @@ Partial Public Class Grid
     Public Function GetTagsInSelectedCells() As ArrayList
         Dim tags As ArrayList = New ArrayList
         For Each cell As GridCell In GetSelectedCells()
-            tags.AddRange(cell.TagsWithIndentifiers)
+            tags.AddRange(cell.TagsWithIdentifiers)
         Next
         Return tags
     End Function
@@ -744,7 +744,7 @@ Partial Public Class Grid
         ' itself.
         Dim cell As GridCell = GetCell(_selectStartInfo).SpannedBy
         If Not cell.IsSectionHeader Then
-            Dim tags As Parser.Tag() = cell.TagsWithIndentifiers()
+            Dim tags As Parser.Tag() = cell.TagsWithIdentifiers()
             ' A single tag is returned outright. With several tags, one must already be selected.
             If tags.Length = 1 Then
                 Return tags(0)

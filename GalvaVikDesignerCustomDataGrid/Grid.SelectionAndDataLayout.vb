@@ -445,8 +445,8 @@ Partial Public Class Grid
             curTag = selectedTag
         ElseIf Not CurrentCell Is Nothing Then
             Dim rootCell As GridCell = DirectCast(CurrentCell, GridCell).SpannedBy
-            If rootCell.SpannedBy.TagsWithIndentifiers().Length = 1 Then
-                curTag = rootCell.SpannedBy.TagsWithIndentifiers()(0)
+            If rootCell.SpannedBy.TagsWithIdentifiers().Length = 1 Then
+                curTag = rootCell.SpannedBy.TagsWithIdentifiers()(0)
             End If
         End If
 

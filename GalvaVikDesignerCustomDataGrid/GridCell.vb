@@ -273,15 +273,15 @@ Public Class GridCell
         Try
             ' An index of -1, or any index outside the identifier list, just leaves the selection
             ' empty.
-            If index >= 0 AndAlso index < TagsWithIndentifiers.Length Then
+            If index >= 0 AndAlso index < TagsWithIdentifiers.Length Then
                 Dim children As ArrayList
                 Dim selAspGenArray As ArrayList = New ArrayList()
 
-                children = _parser.GetAllGenOrASPXTags(TagsWithIndentifiers()(index))
+                children = _parser.GetAllGenOrASPXTags(TagsWithIdentifiers()(index))
                 ' The chosen tag goes first and its Gen/ASPX descendants follow. GetSelectedTag
                 ' and GetSelectedTagName read only entry 0, while painting highlights every entry
                 ' that is displayed.
-                selAspGenArray.Add(TagsWithIndentifiers()(index))
+                selAspGenArray.Add(TagsWithIdentifiers()(index))
                 selAspGenArray.AddRange(children)
 
                 _selectedTagsArray.AddRange(selAspGenArray)
@@ -301,9 +301,9 @@ Public Class GridCell
 
     Public Function GetTagIndex(ByVal tag As Tag) As Integer
         Dim index As Integer
-        For index = 0 To TagsWithIndentifiers.Length - 1
+        For index = 0 To TagsWithIdentifiers.Length - 1
             ' Tags are matched by reference, not by name.
-            If tag Is TagsWithIndentifiers()(index) Then
+            If tag Is TagsWithIdentifiers()(index) Then
                 Return index
             End If
         Next
@@ -383,13 +383,8 @@ Public Class GridCell
     End Function
     Public Function GetTextUnderMouse(ByVal mousePos As Point) As String
         Dim tagRow As Integer
-        Dim cellRect As Rectangle
-        Dim contentRect As Rectangle
         Dim tags() As String
-        Dim tagName As String = ""
 
-        cellRect = Grid.GetCellDisplayRectangle(ColumnIndex, RowIndex, False)
-        contentRect = ContentBounds
         tags = FormattedValueArray
         tagRow = GetTagIndexUnderMouse(mousePos)
 
@@ -405,7 +400,6 @@ Public Class GridCell
         Dim contentRect As Rectangle
         Dim rowHeight As Integer
         Dim tags() As String
-        Dim tagName As String = ""
         Dim offsetRelative As Integer
         Dim offsetAbsolute As Integer
 
@@ -456,7 +450,7 @@ Public Class GridCell
     Public Function GetFormattedValueString() As String
         Return _formattedValueString
     End Function
-    Public Function TagsWithIndentifiers() As Tag()
+    Public Function TagsWithIdentifiers() As Tag()
         Return _displayedTag
     End Function
     Public Function GetTagByName(ByVal tagName As String) As Tag
@@ -480,15 +474,15 @@ Public Class GridCell
         ' again and rebuilds the identifier lists.
         Value = _parser.ToString
     End Sub
-    Public Sub RemoveTag(ByVal tagToBeRemove As Tag)
-        Dim nextSibling As Tag = tagToBeRemove.GetNextSibling
+    Public Sub RemoveTag(ByVal tagToRemove As Tag)
+        Dim nextSibling As Tag = tagToRemove.GetNextSibling
         If Not nextSibling Is Nothing Then
             Dim fullTagValueWithChild As String = nextSibling.GetFullTagValueWithChild
             If fullTagValueWithChild.Trim = "" Then
                 _parser.Remove(nextSibling, True)
             End If
         End If
-        _parser.Remove(tagToBeRemove, True)
+        _parser.Remove(tagToRemove, True)
         Value = _parser.ToString
     End Sub
     Public Sub InsertTagBefore(ByVal siblingTagName As String, ByVal contentToInsert As String)
@@ -584,8 +578,7 @@ Public Class GridCell
         End If
     End Sub
     Public Function IsSelectedCtrl(ByVal index As Integer) As Boolean
-        Dim selectedTag As Tag = _displayedTag(index)
-        Return _selectedTagsArray.Contains(selectedTag)
+        Return _selectedTagsArray.Contains(_displayedTag(index))
     End Function
 
     'set border draw here
@@ -684,14 +677,14 @@ Public Class GridCell
         ' underline sits under its own identifier.
         height = Style.Padding.Top + cellBounds.Y
         Dim dgCommand As DataGridCommand
-        Dim tag2 As Tag
-        For Each tag2 In _displayedTag
-            dgCommand = New DataGridCommand(CommandType.GetTagPropertyVisible, New Object() {tag2})
+        Dim underlinedTag As Tag
+        For Each underlinedTag In _displayedTag
+            dgCommand = New DataGridCommand(CommandType.GetTagPropertyVisible, New Object() {underlinedTag})
             Grid.RaiseSendCommand(dgCommand)
             ' Visibility is asked of the grid for each tag. A ReturnObj of Nothing converts to
             ' False, so no underline is drawn.
             If Convert.ToBoolean(dgCommand.ReturnObj) Then
-                Dim width As Single = Utils.MeasureDisplayStringWidth(graphics, tag2.Identifier, _selectedStyle.Font)
+                Dim width As Single = Utils.MeasureDisplayStringWidth(graphics, underlinedTag.Identifier, _selectedStyle.Font)
                 graphics.DrawLine(Pens.Black, cellBounds.X + cellStyle.Padding.Left + 2, height + ctrlH, width + cellBounds.X + cellStyle.Padding.Left, height + ctrlH)
             End If
             height += ctrlH
@@ -801,22 +794,22 @@ Public Class GridCell
             drawBorderR = True
         End If
 
-        Dim borderStyle As New Pen(Color.Black, 2.0F)
+        Dim outlinePen As New Pen(Color.Black, 2.0F)
         If drawBorderT Then
             ' The 2-pixel pen is offset by one pixel from the edge so the line stays inside the
             ' cell bounds.
-            graphics.DrawLine(borderStyle, CSng(cellBounds.X), CSng(cellBounds.Y + 1), CSng(cellBounds.X + cellBounds.Width), CSng(cellBounds.Y + 1))
+            graphics.DrawLine(outlinePen, CSng(cellBounds.X), CSng(cellBounds.Y + 1), CSng(cellBounds.X + cellBounds.Width), CSng(cellBounds.Y + 1))
         End If
         If drawBorderB Then
-            graphics.DrawLine(borderStyle, CSng(cellBounds.X), CSng(cellBounds.Y + cellBounds.Height - 1), CSng(cellBounds.X + cellBounds.Width), CSng(cellBounds.Y + cellBounds.Height - 1))
+            graphics.DrawLine(outlinePen, CSng(cellBounds.X), CSng(cellBounds.Y + cellBounds.Height - 1), CSng(cellBounds.X + cellBounds.Width), CSng(cellBounds.Y + cellBounds.Height - 1))
         End If
         If drawBorderL Then
-            graphics.DrawLine(borderStyle, CSng(cellBounds.X + 1), CSng(cellBounds.Y), CSng(cellBounds.X + 1), CSng(cellBounds.Y + cellBounds.Height))
+            graphics.DrawLine(outlinePen, CSng(cellBounds.X + 1), CSng(cellBounds.Y), CSng(cellBounds.X + 1), CSng(cellBounds.Y + cellBounds.Height))
         End If
         If drawBorderR Then
-            graphics.DrawLine(borderStyle, CSng(cellBounds.X + cellBounds.Width - 1), CSng(cellBounds.Y), CSng(cellBounds.X + cellBounds.Width - 1), CSng(cellBounds.Y + cellBounds.Height))
+            graphics.DrawLine(outlinePen, CSng(cellBounds.X + cellBounds.Width - 1), CSng(cellBounds.Y), CSng(cellBounds.X + cellBounds.Width - 1), CSng(cellBounds.Y + cellBounds.Height))
         End If
-        borderStyle.Dispose()
+        outlinePen.Dispose()
     End Sub
 
     Protected Overrides Function SetValue(ByVal rowIndex As Integer, ByVal value As Object) As Boolean
@@ -869,9 +862,9 @@ Public Class GridCell
         _formattedValueString = _formattedValueString.Trim
 
         Dim width As Integer = 100
-        Dim formattedStr2 As String
-        For Each formattedStr2 In _formattedStringArray
-            Dim w As Integer = CInt(Grid.Graphic.MeasureString(formattedStr2, _selectedStyle.Font).Width)
+        Dim measuredStr As String
+        For Each measuredStr In _formattedStringArray
+            Dim w As Integer = CInt(Grid.Graphic.MeasureString(measuredStr, _selectedStyle.Font).Width)
             If width < w Then
                 width = w
             End If
