@@ -380,13 +380,13 @@ Public Class CustomDataGridViewCell
         Dim parser As ASPXParser = New ASPXParser()
         parser.Parse(Me.Value.ToString)
         Dim topParentTagList As ArrayList = parser.GenAndAspInCurrentDomLevel
-        Dim strList As ArrayList = New ArrayList()
+        Dim tagList As ArrayList = New ArrayList()
         For Each tag As Tag In topParentTagList
             If (tag.HasIdentifier) Then
-                strList.Add(tag)
+                tagList.Add(tag)
             End If
         Next
-        Return strList.ToArray(GetType(Tag))
+        Return tagList.ToArray(GetType(Tag))
     End Function
 
     ''' <summary>
@@ -395,8 +395,7 @@ Public Class CustomDataGridViewCell
     Public Function GetTagByName(ByVal tagName As String) As Tag
         Dim parser As ASPXParser = New ASPXParser()
         parser.Parse(Me.Value.ToString)
-        Dim tag As Tag = parser.GetTagById(tagName)
-        Return tag
+        Return parser.GetTagById(tagName)
     End Function
 
     ''' <summary>
