@@ -148,7 +148,7 @@ Public Class DataGridEditor
         RaiseEvent SendCommand(command)
     End Sub
 
-    Private Sub dataGridView_GenTagRemovingFromCell(ByVal e As RemoveFromGridEventArgs) Handles dataGridView.RemoveFromGrid
+    Private Sub dataGridView_RemoveFromGrid(ByVal e As RemoveFromGridEventArgs) Handles dataGridView.RemoveFromGrid
         RaiseEvent RemoveFromGrid(e)
     End Sub
 
@@ -172,7 +172,7 @@ Public Class DataGridEditor
         RaiseEvent RequireUndoRedoButtonChange()
     End Sub
 
-    Private Sub dataGridView_LostFocus1(ByVal sender As Object, ByVal e As EventArgs) Handles dataGridView.LostFocus
+    Private Sub dataGridView_LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles dataGridView.LostFocus
         RaiseEvent RequireUndoRedoButtonChange()
     End Sub
 
@@ -274,7 +274,7 @@ Public Class DataGridEditor
         End Get
     End Property
 
-    Private Sub quickEditor_RequireUndoRedoButtonChange() Handles cellEditor.RequireUndoRedoButtonChange
+    Private Sub cellEditor_RequireUndoRedoButtonChange() Handles cellEditor.RequireUndoRedoButtonChange
         RaiseEvent RequireUndoRedoButtonChange()
     End Sub
 
@@ -282,14 +282,14 @@ Public Class DataGridEditor
         RaiseEvent LayoutChanged(e)
     End Sub
 
-    Private Sub cellChanged() Handles dataGridView.CellChanged
+    Private Sub dataGridView_CellChanged() Handles dataGridView.CellChanged
         RaiseEvent CellSelectionChanged(dataGridView.Position)
     End Sub
 
     ''' <summary>
     ''' A tag of Nothing, or a proforma grid, shows only the base tab.
     ''' </summary>
-    Private Sub cellSelection_Changed(ByVal tag As Tag) Handles dataGridView.CurrentTagChanged
+    Private Sub dataGridView_CurrentTagChanged(ByVal tag As Tag) Handles dataGridView.CurrentTagChanged
         If tag Is Nothing Then
             ResetTabs()
         ElseIf Utils.IsProforma(dataGridView) Then
@@ -311,12 +311,10 @@ Public Class DataGridEditor
 
         If commitPreviousChanges Then CommitChanges()
 
-        Dim gridCell As GridCell
         If dataGridView.CurrentCell Is Nothing OrElse CType(dataGridView.CurrentCell, GridCell).IsSectionHeader Then
             cellEditor.SetCell(CType(Nothing, GridCell))
         Else
-            gridCell = CType(dataGridView.CurrentCell, GridCell).SpannedBy
-            cellEditor.SetCell(gridCell)
+            cellEditor.SetCell(CType(dataGridView.CurrentCell, GridCell).SpannedBy)
             dataGridView.Focus()
         End If
 
@@ -362,12 +360,10 @@ Public Class DataGridEditor
 
         tcEditorTabControl.SuspendLayout()
 
-        Dim id As String = tagId
-
         ResetTabs()
 
-        If id <> "" Then
-            AddCodeTabs(id)
+        If tagId <> "" Then
+            AddCodeTabs(tagId)
         End If
 
         ' Make the last tab active (the one that was active before the selection changed)
