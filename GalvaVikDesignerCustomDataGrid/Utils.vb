@@ -94,7 +94,6 @@ Public Class Utils
     ''' attribute is swallowed, and the lookup then runs on the collection as created.
     ''' </summary>
     Public Shared Function GetTextAlignment(ByVal attrs() As AttributeType) As TextAlignmentType
-        Dim align As TextAlignmentType = TextAlignmentType.Unknown
         Dim style As CssStyleCollection
         style = CssStyleTools.Create
         Dim returnAlign As TextAlignmentType = TextAlignmentType.Unknown
@@ -131,8 +130,6 @@ Public Class Utils
         Dim align As TextAlignmentType = TextAlignmentType.Unknown
         Dim foundOne As Boolean = False
         Dim newAlign As TextAlignmentType = TextAlignmentType.Unknown
-        Dim style As CssStyleCollection
-        style = CssStyleTools.Create
 
         For Each cell In cells
             If cell.SpannedBy Is cell Then
@@ -153,7 +150,6 @@ Public Class Utils
     End Function
 
     Public Shared Function GetVerticalAlignment(ByVal attrs() As AttributeType) As VerticalAlignmentType
-        Dim knownStyle As Boolean = False
         Dim style As CssStyleCollection
         style = CssStyleTools.Create
         Dim returnAlign As VerticalAlignmentType = VerticalAlignmentType.Unknown
@@ -196,8 +192,6 @@ Public Class Utils
         Dim align As VerticalAlignmentType = VerticalAlignmentType.Unknown
         Dim foundOne As Boolean = False
         Dim newAlign As VerticalAlignmentType = VerticalAlignmentType.Unknown
-        Dim style As CssStyleCollection
-        style = CssStyleTools.Create
 
         For Each cell In cells
             If cell.SpannedBy Is cell Then
@@ -224,38 +218,37 @@ Public Class Utils
     Public Shared Function SetTextAlignment(ByRef attrs() As AttributeType, ByVal align As TextAlignmentType) As Boolean
         Dim returnValue As Boolean = False
 
-        Dim styl As String = AttributeType.GetAttributeValue(attrs, "style")
-        Dim style As String = styl
+        Dim style As String = AttributeType.GetAttributeValue(attrs, "style")
 
-        Dim align1 As String = ""
+        Dim alignValue As String = ""
         Select Case align
             Case TextAlignmentType.Center
-                align1 = "center"
+                alignValue = "center"
             Case TextAlignmentType.Left
-                align1 = "left"
+                alignValue = "left"
             Case TextAlignmentType.Justify
-                align1 = "justify"
+                alignValue = "justify"
             Case TextAlignmentType.Right
-                align1 = "right"
-            ' Unknown, or any value outside the enum, leaves align1 empty, which removes
+                alignValue = "right"
+            ' Unknown, or any value outside the enum, leaves alignValue empty, which removes
             ' text-align instead of writing a value.
             Case TextAlignmentType.Unknown
-                align1 = ""
+                alignValue = ""
         End Select
 
         Dim computedstyle As CssStyleCollection
         computedstyle = CssStyleTools.Create
 
         Try
-            computedstyle.Value = styl
+            computedstyle.Value = style
         Catch ex As Exception
 
         End Try
 
-        If align1 = "" Then
+        If alignValue = "" Then
             computedstyle.Remove("text-align")
         Else
-            computedstyle.Add("text-align", align1)
+            computedstyle.Add("text-align", alignValue)
         End If
 
         ' Comparing with the current attribute avoids reporting a change that did not happen. A
@@ -300,25 +293,25 @@ Public Class Utils
         Dim style As String = AttributeType.GetAttributeValue(attrs, "STYLE")
         Dim returnValue As Boolean
 
-        Dim align1 As String = ""
-        ' Unknown has no case, so align1 stays empty and vertical-align is removed.
+        Dim alignValue As String = ""
+        ' Unknown has no case, so alignValue stays empty and vertical-align is removed.
         Select Case align
             Case VerticalAlignmentType.Baseline
-                align1 = "baseline"
+                alignValue = "baseline"
             Case VerticalAlignmentType.Bottom
-                align1 = "bottom"
+                alignValue = "bottom"
             Case VerticalAlignmentType.Middle
-                align1 = "middle"
+                alignValue = "middle"
             Case VerticalAlignmentType.Subscript
-                align1 = "sub"
+                alignValue = "sub"
             Case VerticalAlignmentType.Superscript
-                align1 = "sup"
+                alignValue = "sup"
             Case VerticalAlignmentType.TextTop
-                align1 = "text-top"
+                alignValue = "text-top"
             Case VerticalAlignmentType.TextBottom
-                align1 = "text-bottom"
+                alignValue = "text-bottom"
             Case VerticalAlignmentType.Top
-                align1 = "top"
+                alignValue = "top"
         End Select
 
         Dim computedStyle As CssStyleCollection
@@ -330,10 +323,10 @@ Public Class Utils
 
         End Try
 
-        If align1 = "" Then
+        If alignValue = "" Then
             computedStyle.Remove("vertical-align")
         Else
-            computedStyle.Add("vertical-align", align1)
+            computedStyle.Add("vertical-align", alignValue)
         End If
 
         returnValue = False
