@@ -452,11 +452,11 @@ Partial Public Class Grid
 
         ' The event fires only when the identifier changes, including a change to no tag.
         ' enforced fires it again with the unchanged tag, which may be Nothing.
-        If curTag Is Nothing AndAlso _currentTagtId <> "" Then
-            _currentTagtId = ""
+        If curTag Is Nothing AndAlso _currentTagId <> "" Then
+            _currentTagId = ""
             RaiseEvent CurrentTagChanged(Nothing)
-        ElseIf curTag IsNot Nothing AndAlso curTag.Identifier <> _currentTagtId Then
-            _currentTagtId = curTag.Identifier
+        ElseIf curTag IsNot Nothing AndAlso curTag.Identifier <> _currentTagId Then
+            _currentTagId = curTag.Identifier
             RaiseEvent CurrentTagChanged(curTag)
         ElseIf enforced Then
             RaiseEvent CurrentTagChanged(curTag)
@@ -498,7 +498,7 @@ Partial Public Class Grid
 
     Public ReadOnly Property CurrentTagID() As String
         Get
-            Return _currentTagtId
+            Return _currentTagId
         End Get
     End Property
 

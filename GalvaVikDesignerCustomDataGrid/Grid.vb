@@ -67,7 +67,7 @@ Partial Public Class Grid
 
     Public Sub Initialize(ByVal layoutMgr As BaseLayout, ByVal position As Position)
         _layoutMgr = layoutMgr
-        _currentTagtId = ""
+        _currentTagId = ""
 
         cellMenu = New CellMenu(Me)
         sectionHeaderMenu = New SectionHeaderMenu(Me)
@@ -135,7 +135,7 @@ Partial Public Class Grid
         _rightMouseDownTag = Nothing
         _rightMouseDownPoint = Nothing
         _draggedGenTagName = Nothing
-        _currentTagtId = ""
+        _currentTagId = ""
 
         Dim rowidx As Integer = 1
         InitializeCols(layout)
@@ -236,7 +236,7 @@ Partial Public Class Grid
 
 #End Region
 
-    Private _currentTagtId As String = ""
+    Private _currentTagId As String = ""
 
     ''' <summary>
     ''' Column widths and row heights are recalculated from the cell contents before the base
