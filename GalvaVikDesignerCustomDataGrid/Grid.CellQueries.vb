@@ -121,17 +121,17 @@ Partial Public Class Grid
     End Function
 
     Public Function GetRowsInSection(ByVal section As RowSectionType) As ArrayList
-        Dim style As ArrayList = New ArrayList
+        Dim sectionRows As ArrayList = New ArrayList
         For Each row As GridRow In Rows
             ' Collects only the first contiguous run of content rows for the section. The header
             ' row itself is excluded.
             If GetRowSection(row) = section AndAlso Not row.IsSectionHeader Then
-                style.Add(row)
-            ElseIf style.Count > 0 Then
+                sectionRows.Add(row)
+            ElseIf sectionRows.Count > 0 Then
                 Exit For
             End If
         Next
-        Return style
+        Return sectionRows
     End Function
 #End Region 'End Section/Row/Column API
 
