@@ -106,10 +106,6 @@ Partial Public Class Grid
                     End If
                 End If
             End If
-
-            If scrolled Then
-                Dim topLeftCell As GridCell = Me.GetCell(Me.FirstDisplayedScrollingRowIndex, Me.FirstDisplayedScrollingColumnIndex)
-            End If
         End If
 
         ' The anchor follows the pointer only while no edge scroll applies, so the direction tests
@@ -123,9 +119,9 @@ Partial Public Class Grid
         'END
 
         If infoUnderMouse.RowIndex >= 0 AndAlso infoUnderMouse.ColumnIndex >= 0 Then
-            Dim _cell As GridCell = Me.GetCell(infoUnderMouse)
+            Dim cellUnderMouse As GridCell = Me.GetCell(infoUnderMouse)
 
-            If _cell.IsSectionHeader Then 'dropping an item into a section header is never allowed
+            If cellUnderMouse.IsSectionHeader Then 'dropping an item into a section header is never allowed
                 e.Effect = DragDropEffects.None
             ElseIf e.Data.GetDataPresent("System.Windows.Forms.TreeNode") Then  'dropping from the tree view
                 Dim node As TreeNode = e.Data.GetData("System.Windows.Forms.TreeNode")
@@ -135,9 +131,9 @@ Partial Public Class Grid
                 Else
                     ' The node's Tag must hold an IDragNDropObject. Copy is allowed only if that
                     ' object accepts the cell's section and an insert index exists.
-                    Dim obj As GalvaVik.DesignerUI.IDragNDropObject = node.Tag
+                    Dim dragObject As GalvaVik.DesignerUI.IDragNDropObject = node.Tag
 
-                    If obj.CanDrop(Me.GetCellSection(_cell)) AndAlso Me.GetInsertIndex(infoUnderMouse, clientPoint) >= 0 Then
+                    If dragObject.CanDrop(Me.GetCellSection(cellUnderMouse)) AndAlso Me.GetInsertIndex(infoUnderMouse, clientPoint) >= 0 Then
                         e.Effect = DragDropEffects.Copy
                     Else
                         e.Effect = DragDropEffects.None
@@ -213,10 +209,10 @@ Partial Public Class Grid
 
                             'make sure there is still one single cell on each row of the dragging section in the section to be dropped into
                             'because the spanning cells' section is always the same section...
-                            Dim l1 As ArrayList = Me.GetSpannedCells(Me._dragDropCellInfo.LeftColumnIndexToDrop, Me._dragDropCellInfo.TopRowIndexToDrop, Me._dragDropCellInfo.DraggingColumnSize, Me._dragDropCellInfo.DraggingRowSize)
-                            Dim l2 As ArrayList = Me.GetSpannedCells(Me._dragDropCellInfo.LeftColumnIndexDragging, Me._dragDropCellInfo.TopRowIndexDragging, Me._dragDropCellInfo.DraggingColumnSize, Me._dragDropCellInfo.DraggingRowSize)
+                            Dim dropSpannedCells As ArrayList = Me.GetSpannedCells(Me._dragDropCellInfo.LeftColumnIndexToDrop, Me._dragDropCellInfo.TopRowIndexToDrop, Me._dragDropCellInfo.DraggingColumnSize, Me._dragDropCellInfo.DraggingRowSize)
+                            Dim draggedSpannedCells As ArrayList = Me.GetSpannedCells(Me._dragDropCellInfo.LeftColumnIndexDragging, Me._dragDropCellInfo.TopRowIndexDragging, Me._dragDropCellInfo.DraggingColumnSize, Me._dragDropCellInfo.DraggingRowSize)
 
-                            If l1.Count <> l2.Count Then
+                            If dropSpannedCells.Count <> draggedSpannedCells.Count Then
                                 e.Effect = DragDropEffects.None
                                 Exit Sub
                             End If
@@ -236,7 +232,7 @@ Partial Public Class Grid
                             End If
                         End Try
                     End If
-                ElseIf Me.GetCellSection(Me.GetCell(Me._selectStartInfo)) <> Me.GetCellSection(_cell) Then        ' not moving the same section
+                ElseIf Me.GetCellSection(Me.GetCell(Me._selectStartInfo)) <> Me.GetCellSection(cellUnderMouse) Then        ' not moving the same section
                     e.Effect = DragDropEffects.None
                 Else
                     Dim insIx As Int32 = Me.GetInsertIndex(infoUnderMouse, clientPoint)
@@ -246,7 +242,7 @@ Partial Public Class Grid
                     Else
                         Dim movingIndex As Int32 = -1
                         Dim foundIndex As Int32
-                        Dim vals As String() = _cell.FormattedValueArray()
+                        Dim vals As String() = cellUnderMouse.FormattedValueArray()
                         ' The loop does not stop early, so movingIndex ends at the last value
                         ' equal to the dragged tag name. A value of -1 means the tag is not in
                         ' this cell, and any valid insert index is a move.
@@ -263,7 +259,7 @@ Partial Public Class Grid
                                 If insIx - 1 < vals.Length Then
                                     ' Inserting right after a selected control is also treated as
                                     ' no move.
-                                    If _cell.IsSelectedCtrl(insIx - 1) Then isMoving = False
+                                    If cellUnderMouse.IsSelectedCtrl(insIx - 1) Then isMoving = False
                                 End If
                             End If
                         End If
@@ -500,7 +496,7 @@ Partial Public Class Grid
                 ' that owns a merged area. Example: from row 5 with a header at row 4, row 3 is
                 ' chosen.
                 Do
-                    infCellToSelectAbove = CType(Me.GetCell(infCurrentCell.RowIndex - upCellToSelectAbove, infCurrentCell.ColumnIndex), GridCell)
+                    infCellToSelectAbove = Me.GetCell(infCurrentCell.RowIndex - upCellToSelectAbove, infCurrentCell.ColumnIndex)
                     If infCellToSelectAbove Is Nothing Then 'we are at the top of the grid
                         Exit Do
                     ElseIf infCellToSelectAbove.IsSectionHeader Then
@@ -522,7 +518,7 @@ Partial Public Class Grid
                 Dim infCellToSelectBelow As GridCell = Nothing
 
                 Do
-                    infCellToSelectBelow = CType(Me.GetCell(infCurrentCell.RowIndex + downCellToSelectBelow, infCurrentCell.ColumnIndex), GridCell)
+                    infCellToSelectBelow = Me.GetCell(infCurrentCell.RowIndex + downCellToSelectBelow, infCurrentCell.ColumnIndex)
 
                     If infCellToSelectBelow Is Nothing Then 'we are at the bottom of the grid
                         Exit Do
@@ -567,18 +563,18 @@ Partial Public Class Grid
                 End Try
                 'END
             ElseIf e.KeyCode = Keys.End AndAlso Me.IsCtrlKeyDown Then
-                Dim ri As GridRow = Me.GetLastRowWithData
-                Dim ci As GridColumn = Me.GetLastColumnWithData
-                If Not ri Is Nothing AndAlso Not ci Is Nothing Then
+                Dim lastDataRow As GridRow = Me.GetLastRowWithData
+                Dim lastDataColumn As GridColumn = Me.GetLastColumnWithData
+                If Not lastDataRow Is Nothing AndAlso Not lastDataColumn Is Nothing Then
                     ' Ctrl+End goes to the cell at the last row and last column holding data, or
                     ' nowhere if either is missing.
-                    cellToSelect = Me.GetCell(ri.Index, ci.Index).SpannedBy
+                    cellToSelect = Me.GetCell(lastDataRow.Index, lastDataColumn.Index).SpannedBy
                 End If
             ElseIf e.KeyCode = Keys.End Then
-                Dim ci As GridColumn = Me.GetLastColumnWithData
+                Dim lastDataColumn As GridColumn = Me.GetLastColumnWithData
                 Dim leftCell As GridCell = Me.GetFirstSelectedCell
-                If Not leftCell Is Nothing AndAlso Not ci Is Nothing Then
-                    cellToSelect = Me.GetCell(leftCell.RowIndex, ci.Index).SpannedBy
+                If Not leftCell Is Nothing AndAlso Not lastDataColumn Is Nothing Then
+                    cellToSelect = Me.GetCell(leftCell.RowIndex, lastDataColumn.Index).SpannedBy
                 End If
             ElseIf e.KeyCode = Keys.Home AndAlso Me.IsCtrlKeyDown Then
                 cellToSelect = Me.GetFirstCellInGrid
@@ -589,10 +585,9 @@ Partial Public Class Grid
             ElseIf e.KeyCode = Keys.Oemplus OrElse e.KeyCode = Keys.Add Then
                 ' ZoomIn carries the selected tag, while ZoomOut is sent without one.
                 Dim tag As GalvaVik.Parser.Tag = Me.GetSelectedTag()
-                Dim _gridCommand As New DataGridCommand(CommandType.ZoomIn, tag)
-                RaiseEvent SendCommand(_gridCommand)
+                Dim gridCommand As New DataGridCommand(CommandType.ZoomIn, tag)
+                RaiseEvent SendCommand(gridCommand)
             ElseIf e.KeyCode = Keys.OemMinus OrElse e.KeyCode = Keys.Subtract Then
-                Dim tag As GalvaVik.Parser.Tag = Me.GetSelectedTag
                 Dim gridCommand As New DataGridCommand(CommandType.ZoomOut)
                 RaiseEvent SendCommand(gridCommand)
             End If
@@ -735,8 +730,8 @@ Partial Public Class Grid
         ' A double-click on a header, where an index is -1, sends nothing.
         If inf.RowIndex <> -1 AndAlso inf.ColumnIndex <> -1 Then
             Dim tag As GalvaVik.Parser.Tag = Me.GetDoubleClickProcessTag()
-            Dim c As New DataGridCommand(CommandType.DoubleClickTag, tag)
-            RaiseEvent SendCommand(c)
+            Dim command As New DataGridCommand(CommandType.DoubleClickTag, tag)
+            RaiseEvent SendCommand(command)
         End If
     End Sub
 
