@@ -240,13 +240,11 @@ Partial Public Class Grid
         'cell to merge into, the first cell
         Dim primaryCell As GridCell
         Dim htmlContent As String = ""
-        ' bottomMostRow and rightMostColums collect the smallest row and column index;
-        ' topMostRow and leftMostColums collect the largest. The first cell replaces the
-        ' seeds.
-        Dim rightMostColums As Integer = 1000
-        Dim leftMostColums As Integer = -1
-        Dim bottomMostRow As Integer = 1000
-        Dim topMostRow As Integer = -1
+        ' The bounds start at seeds that the first cell replaces.
+        Dim leftColumn As Integer = 1000
+        Dim rightColumn As Integer = -1
+        Dim topRow As Integer = 1000
+        Dim bottomRow As Integer = -1
 
         Dim rowIndex As Integer
         Dim colIndex As Integer
@@ -256,17 +254,17 @@ Partial Public Class Grid
         For Each cell In cells
             rowIndex = cell.RowIndex
             colIndex = cell.ColumnIndex
-            If rowIndex < bottomMostRow Then
-                bottomMostRow = rowIndex
+            If rowIndex < topRow Then
+                topRow = rowIndex
             End If
-            If rowIndex > topMostRow Then
-                topMostRow = rowIndex
+            If rowIndex > bottomRow Then
+                bottomRow = rowIndex
             End If
-            If colIndex < rightMostColums Then
-                rightMostColums = colIndex
+            If colIndex < leftColumn Then
+                leftColumn = colIndex
             End If
-            If colIndex > leftMostColums Then
-                leftMostColums = colIndex
+            If colIndex > rightColumn Then
+                rightColumn = colIndex
             End If
 
             'the first cell takes all the properties
@@ -297,8 +295,8 @@ Partial Public Class Grid
         primaryCell.Value = htmlContent.Trim()
         ' Example: cells in rows 2 to 3 and columns 1 to 3 give RowSpan 3 - 2 + 1 = 2 and
         ' CellSpan 3 - 1 + 1 = 3.
-        primaryCell.RowSpan = topMostRow - bottomMostRow + 1
-        primaryCell.CellSpan = leftMostColums - rightMostColums + 1
+        primaryCell.RowSpan = bottomRow - topRow + 1
+        primaryCell.CellSpan = rightColumn - leftColumn + 1
     End Sub
 
 
@@ -376,11 +374,10 @@ Partial Public Class Grid
         ' left cell
         Dim c As GridCell
         Dim row As GridRow
-        Dim mergedCellArray As New ArrayList()
         Dim mergedRightCellArray As New Hashtable()
         For Each row In Rows
             c = GetCell(row.Index, colIndex)
-            prev = DirectCast(c.SpannedBy, GridCell)
+            prev = c.SpannedBy
             ' A tall span is met once for each row it covers, and the hashtable keeps an
             ' already split primary from being split again. Primaries whose span does not
             ' cross the boundary are not recorded; each later row rechecks them with no
@@ -445,11 +442,10 @@ Partial Public Class Grid
         ' top cell
         Dim c As GridCell
         Dim col As GridColumn
-        Dim mergedCellArray As New ArrayList()
         Dim mergedTopCellArray As New Hashtable()
         For Each col In Columns
             c = GetCell(rowIndex, col.Index)
-            prev = DirectCast(c.SpannedBy, GridCell)
+            prev = c.SpannedBy
             ' A wide span is met once for each column it covers, and the hashtable keeps it
             ' from being split twice.
             If Not mergedTopCellArray.Contains(prev) Then
@@ -542,7 +538,7 @@ Partial Public Class Grid
                                 ByVal cutColCount As Integer)
 
         'we run our copy and paste algorithm here
-        Dim temp1 As ArrayList = GetCellsInRowAndCol(fromCell.RowIndex, fromCell.ColumnIndex, cutRowCount, cutColCount)
+        Dim sourceRows As ArrayList = GetCellsInRowAndCol(fromCell.RowIndex, fromCell.ColumnIndex, cutRowCount, cutColCount)
 
         Dim r As Integer
         Dim ci As Integer
@@ -554,10 +550,10 @@ Partial Public Class Grid
         Dim gentagsList As New ArrayList
         Dim removedAttributesId As New ArrayList
 
-        ' temp1 holds one ArrayList of GridCell per source row. The target block at toCell
+        ' sourceRows holds one ArrayList of GridCell per source row. The target block at toCell
         ' must already have as many rows, and as many columns as each source row.
-        For r = 0 To temp1.Count - 1
-            currentTempRowArray = DirectCast(temp1(r), ArrayList).ToArray(GetType(GridCell))
+        For r = 0 To sourceRows.Count - 1
+            currentTempRowArray = DirectCast(sourceRows(r), ArrayList).ToArray(GetType(GridCell))
             For ci = 0 To currentTempRowArray.Length - 1
                 y = r + toCell.RowIndex
                 x = ci + toCell.ColumnIndex
@@ -979,7 +975,6 @@ Partial Public Class Grid
 
         UpdateColumnHeaderText()
 
-        Dim temp As GridColumn = GetSelectedLeftColumn()
         _selectStartInfo = _dragDropColInfo.GetSelectStartInfoAfterDrop(Me.GetSelectedLeftColumn())
 
         Return True
@@ -992,9 +987,9 @@ Partial Public Class Grid
     Public Function InsertColLeft(ByVal insertIndex As Integer, Optional ByVal numOfCol As Integer = 1) As ArrayList
         Dim list As New ArrayList
         Dim colIndex As Integer
-        Dim spanedColumns As Hashtable
-        Dim aboveCell As GridCell
-        Dim belowCell As GridCell
+        Dim spannedColumns As Hashtable
+        Dim rightCell As GridCell
+        Dim newCell As GridCell
 
         Dim currentAttributes As AttributeType()
         Dim rowIndex As Integer
@@ -1012,45 +1007,45 @@ Partial Public Class Grid
             'so in the following forLoop, we do not increase
             'the CellSpan more then needed. the special case is
             'when the inserted column is at the rightmost side
-            spanedColumns = New Hashtable
+            spannedColumns = New Hashtable
 
             For rowIndex = 0 To Me.Rows.Count - 1
-                ' aboveCell is the cell to the right of the new one and belowCell is the new
-                ' one. insertIndex must be below the old ColumnCount so that aboveCell exists.
-                aboveCell = GetCell(rowIndex, insertIndex + 1)
-                belowCell = GetCell(rowIndex, insertIndex)
+                ' rightCell is the cell to the right of the new one and newCell is the new
+                ' one. insertIndex must be below the old ColumnCount so that rightCell exists.
+                rightCell = GetCell(rowIndex, insertIndex + 1)
+                newCell = GetCell(rowIndex, insertIndex)
 
-                If aboveCell.Border.Left Then
+                If rightCell.Border.Left Then
                     '-- has a border on the left, so it cannot be
                     'a merged cell for sure.. in that case make it
                     'un-merged
-                    belowCell.SpannedBy = belowCell
+                    newCell.SpannedBy = newCell
                 Else
                     '-- just copy the calculated value : border property
-                    belowCell.Border.Top = aboveCell.Border.Top
-                    belowCell.Border.Bottom = aboveCell.Border.Bottom
-                    belowCell.Border.Left = False
-                    belowCell.Border.Right = False
+                    newCell.Border.Top = rightCell.Border.Top
+                    newCell.Border.Bottom = rightCell.Border.Bottom
+                    newCell.Border.Left = False
+                    newCell.Border.Right = False
 
                     '-- indicate that this grid is part of the above
                     'spanner
-                    belowCell.SpannedBy = aboveCell.SpannedBy
+                    newCell.SpannedBy = rightCell.SpannedBy
 
                     'increase the spanned cell count, if it got merged
-                    If Not spanedColumns.Contains(belowCell.SpannedBy) Then
-                        DirectCast(belowCell.SpannedBy, GridCell).CellSpan += 1
-                        spanedColumns.Add(belowCell.SpannedBy, belowCell.SpannedBy)
+                    If Not spannedColumns.Contains(newCell.SpannedBy) Then
+                        newCell.SpannedBy.CellSpan += 1
+                        spannedColumns.Add(newCell.SpannedBy, newCell.SpannedBy)
                     End If
-                End If 'if aboveCell.Border.Left
+                End If 'if rightCell.Border.Left
 
                 ' A section header cell copies its neighbour's value and its attributes are
                 ' not touched. Other cells take the attributes of the neighbouring span's
                 ' primary.
-                If aboveCell.IsSectionHeader Then
-                    belowCell.Value = aboveCell.Value
+                If rightCell.IsSectionHeader Then
+                    newCell.Value = rightCell.Value
                 Else
                     ' Remove the span attributes
-                    currentAttributes = AttributeType.Clone(aboveCell.SpannedBy.Attributes) '获得旧的attributes. getting the attributes of the cell's parent (DIV tags)
+                    currentAttributes = AttributeType.Clone(rightCell.SpannedBy.Attributes) '获得旧的attributes. getting the attributes of the cell's parent (DIV tags)
                     ' Bug# 2734 - Assign new GUID to the new added cell
                     If AttributeType.HasAttribute(currentAttributes, "id") Then
                         ' ReturnObj is used as the new id, so a SendCommand handler must fill
@@ -1062,7 +1057,7 @@ Partial Public Class Grid
                         currentAttributes = AttributeType.AddOrUpdateAttribute(currentAttributes, "id", cellCommand.ReturnObj.ToString())
                     End If
 
-                    belowCell.SetAttributes(currentAttributes, True)
+                    newCell.SetAttributes(currentAttributes, True)
                 End If
             Next
         Next
