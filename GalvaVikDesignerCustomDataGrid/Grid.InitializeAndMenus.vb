@@ -124,7 +124,6 @@ Partial Public Class Grid
 
             Dim pointer As Drawing.Point = New Drawing.Point(0, 0)
             Dim ii, n, m As Integer
-            Dim obj As Object
             Dim a, b As Integer
             Dim s As String
             For ii = 0 To dataLayout.Row.Length - 1
@@ -134,7 +133,6 @@ Partial Public Class Grid
                     ' placed. Its RowSpan x CellSpan block is then marked taken, so later
                     ' cells flow around spans from earlier rows.
                     pointer = GetFirstNonEmptyObj(colArr, pointer.X, pointer.Y)
-                    obj = colArr(pointer.X, pointer.Y)
                     a = pointer.X
                     b = pointer.Y
                     s = rowControls(ii).Cell(n).Value
@@ -162,10 +160,10 @@ Partial Public Class Grid
                 tmpWid = 100 'This 100 is to assure a minimum width for the column
                 For a = 0 To row - 1
                     tmpColParse = parseArr(a, b)
-                    Dim op As System.Collections.ArrayList = tmpColParse.GenAndAspInCurrentDomLevel
+                    Dim tags As System.Collections.ArrayList = tmpColParse.GenAndAspInCurrentDomLevel
                     Dim cellFont As Font
                     Dim textWidth As Integer
-                    For Each t As Parser.Tag In op
+                    For Each t As Parser.Tag In tags
                         ' Text is measured in a fixed 8.25-point regular font, whatever the
                         ' grid's Font is.
                         cellFont = New Font("Microsoft Sans Serif", 8.25!, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
@@ -209,13 +207,11 @@ Partial Public Class Grid
 
             Dim pointer As System.Drawing.Point = New System.Drawing.Point(0, 0)
             Dim ii, n, m As Integer
-            Dim obj As Object
             Dim colNum, rowNum As Integer
             Dim s As String
             For ii = 0 To rowControls.Length - 1
                 For n = 0 To rowControls(ii).Cell.Length - 1
                     pointer = GetFirstNonEmptyObj(colArr, pointer.X, pointer.Y)
-                    obj = colArr(pointer.X, pointer.Y)
                     rowNum = pointer.X
                     colNum = pointer.Y
                     s = rowControls(ii).Cell(n).Value
@@ -237,23 +233,21 @@ Partial Public Class Grid
             ReDim heights(row - 1)
             Dim tmpHeight As Integer
             Dim pixelsPerLine As Integer = 13
-            ' In this loop colNum is the row index and rowNum the column index, the reverse of
-            ' their use above.
-            For colNum = 0 To row - 1
+            For rowNum = 0 To row - 1
                 tmpHeight = 0
-                For rowNum = 0 To col - 1
-                    tmpColParse = parseArr(colNum, rowNum)
-                    Dim op As System.Collections.ArrayList = tmpColParse.GenAndAspInCurrentDomLevel
-                    Dim requiredHeight As Integer = pixelsPerLine * op.Count
+                For colNum = 0 To col - 1
+                    tmpColParse = parseArr(rowNum, colNum)
+                    Dim tags As System.Collections.ArrayList = tmpColParse.GenAndAspInCurrentDomLevel
+                    Dim requiredHeight As Integer = pixelsPerLine * tags.Count
                     If tmpHeight < requiredHeight Then
                         tmpHeight = requiredHeight
                     End If
                 Next
-                heights(colNum) = tmpHeight + 17
+                heights(rowNum) = tmpHeight + 17
 
                 'assure the default minimum size
-                If heights(colNum) < 34 Then
-                    heights(colNum) = 34
+                If heights(rowNum) < 34 Then
+                    heights(rowNum) = 34
                 End If
             Next
             Return heights
@@ -296,23 +290,23 @@ Partial Public Class Grid
     ''' <summary>
     ''' Expects the section's rows to already be in the grid. Every grid cell of the section
     ''' ends up with SpannedBy set: anchors point to themselves and covered cells to their
-    ''' anchor. cells is indexed relative to the section, and c, the section's first cell,
+    ''' anchor. cells is indexed relative to the section, and firstCell, the section's first cell,
     ''' converts absolute grid indexes back to it.
     ''' </summary>
     Private Sub InitializeGridCells(ByVal dataLayout As DataLayout, ByVal rowSection As RowSectionType, _
                                                                      ByRef rowStartHeaderNumber As Integer)
         Dim rowControls As RowControl() = dataLayout.GetRowsByType(rowSection)
         If Not rowControls Is Nothing AndAlso rowControls.Length > 0 Then
-            Dim l As System.Collections.ArrayList = GetRowsInSection(rowSection)
-            Dim c As GridCell = CType(l(0), GridRow).Cells(0)
+            Dim sectionRows As System.Collections.ArrayList = GetRowsInSection(rowSection)
+            Dim firstCell As GridCell = CType(sectionRows(0), GridRow).Cells(0)
             Dim cells As GridCell(,) = New GridCell(RowCount - 1, ColumnCount - 1) {}
             Dim i, j As Integer
             Dim rowControlIndex As Integer = 0
 
-            For j = 0 To l.Count - 1
-                Dim r As GridRow = l(j)
+            For j = 0 To sectionRows.Count - 1
+                Dim row As GridRow = sectionRows(j)
                 For i = 0 To ColumnCount - 1
-                    cells(j, i) = r.Cells(i)
+                    cells(j, i) = row.Cells(i)
                 Next
             Next
             Dim tmpGridCell As GridCell
@@ -340,7 +334,7 @@ Partial Public Class Grid
                                 nextCell.SpannedBy = tmpGridCell
                                 ' Covered cells are removed from the free slots so they are
                                 ' never chosen as anchors.
-                                cells(spanRowIndex - c.RowIndex, spanCellIndex - c.ColumnIndex) = Nothing
+                                cells(spanRowIndex - firstCell.RowIndex, spanCellIndex - firstCell.ColumnIndex) = Nothing
                             End If
                         Next
                     Next
@@ -612,13 +606,13 @@ Partial Public Class Grid
     End Sub
 
     Public Sub insertTabContainerMI_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim l As System.Collections.ArrayList = GetSelectedCells()
+        Dim selectedCells As System.Collections.ArrayList = GetSelectedCells()
         ' A single empty cell gets a new, empty tab container. Otherwise the content of each
         ' selected anchor is wrapped, and covered and empty cells are skipped so no anchor is
         ' sent twice. Several empty cells selected together produce no container.
-        Dim isSingleEmptyCell As Boolean = (IsOnlyOneCellSelected AndAlso DirectCast(l(0), GridCell).StringValue.Trim() = "")
+        Dim isSingleEmptyCell As Boolean = (IsOnlyOneCellSelected AndAlso DirectCast(selectedCells(0), GridCell).StringValue.Trim() = "")
         If isSingleEmptyCell Then
-            Dim c As GridCell = l(0)
+            Dim c As GridCell = selectedCells(0)
             Dim cmd As DataGridCommand = New DataGridCommand(CommandType.CreateTabContainer, _
                                                                 New Object() {"", GetCellSection(c)})
             RaiseEvent SendCommand(cmd)
@@ -626,7 +620,7 @@ Partial Public Class Grid
                 c.Value = cmd.ReturnObj.ToString
             End If
         Else
-            For Each c As GridCell In l
+            For Each c As GridCell In selectedCells
                 If c.SpannedBy Is c AndAlso c.StringValue.Trim() <> "" Then
                     Dim cmd As DataGridCommand = New DataGridCommand(CommandType.CreateTabContainer, _
                                                                         New Object() {c.StringValue, GetCellSection(c)})
