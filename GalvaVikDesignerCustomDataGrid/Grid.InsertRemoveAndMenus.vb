@@ -77,18 +77,18 @@ Partial Public Class Grid
 
             Dim colIndex As Integer
             For colIndex = 0 To Me.Rows(insertIndex).Cells.Count - 1
-                Dim aboveCell As GridCell = Me.GetCell(insertIndex + 1, colIndex)
+                Dim belowCell As GridCell = Me.GetCell(insertIndex + 1, colIndex)
                 Dim cell As GridCell = Me.GetCell(insertIndex, colIndex)
                 ' If the cell below is the start of a cell, the new cell
                 ' doesn't span anything.  Else add it to the existing span.
-                If aboveCell.Border.Top Then
+                If belowCell.Border.Top Then
                     cell.SpannedBy = cell
                 Else
-                    cell.Border.Left = aboveCell.Border.Left
-                    cell.Border.Right = aboveCell.Border.Right
+                    cell.Border.Left = belowCell.Border.Left
+                    cell.Border.Right = belowCell.Border.Right
                     cell.Border.Top = False
                     cell.Border.Bottom = False
-                    cell.SpannedBy = aboveCell.SpannedBy
+                    cell.SpannedBy = belowCell.SpannedBy
                     If Not spans.Contains(cell.SpannedBy) Then
                         cell.SpannedBy.RowSpan += 1
                         spans.Add(cell.SpannedBy, cell.SpannedBy)
@@ -96,7 +96,7 @@ Partial Public Class Grid
                 End If
 
                 'assign new Id to each col attributes of the row cells
-                Dim attributes() As AttributeType = aboveCell.SpannedBy.Attributes
+                Dim attributes() As AttributeType = belowCell.SpannedBy.Attributes
                 attributes = AttributeType.Clone(attributes)
                 If AttributeType.HasAttribute(attributes, "id") Then
                     Dim cmd As DataGridCommand = New DataGridCommand(CommandType.GetNewID, New Object() {AttributeType.GetAttributeValue(attributes, "id")})
