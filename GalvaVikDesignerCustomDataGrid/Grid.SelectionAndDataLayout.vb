@@ -162,16 +162,14 @@ Partial Public Class Grid
         ' The index represent where the new line should be inserted
 
 
-        Dim v As String = ""
         Dim insertIndex As Integer
         Dim alignTo As Integer
-        Dim buf As Single
+        Dim lineWidth As Single
 
 
         Dim cellRect As Rectangle = GetCellDisplayRectangle(hit.ColumnIndex, hit.RowIndex, False)
         Dim contentRect As Rectangle = Me.Rows(hit.RowIndex).Cells(hit.ColumnIndex).ContentBounds
         Dim cell As GridCell = GetCell(hit)
-        Dim stringToRender As String = cell.StringValue
         Dim buffer As String() = cell.SpannedBy.FormattedValueArray()
         ' Returns an index from 0 to buffer.Length. When the cell has no lines, the only
         ' position is 0.
@@ -214,15 +212,15 @@ Partial Public Class Grid
         ' A click to the right of the text of the line above or below the gap appends after
         ' the last line instead.
         If insertIndex > 0 Then
-            buf = Utils.MeasureDisplayStringWidth(_graphics, buffer(insertIndex - 1), cell.Style.Font)
-            If relativeX > buf Then
+            lineWidth = Utils.MeasureDisplayStringWidth(_graphics, buffer(insertIndex - 1), cell.Style.Font)
+            If relativeX > lineWidth Then
                 Return buffer.Length
             End If
         End If
 
         If buffer.Length > insertIndex Then
-            buf = Utils.MeasureDisplayStringWidth(_graphics, buffer(insertIndex), cell.Style.Font)
-            If relativeX > buf Then
+            lineWidth = Utils.MeasureDisplayStringWidth(_graphics, buffer(insertIndex), cell.Style.Font)
+            If relativeX > lineWidth Then
                 Return buffer.Length
             End If
         End If
@@ -266,11 +264,11 @@ Partial Public Class Grid
             ht.Add(cell, New Hashtable)
         End If
 
-        Dim b As Hashtable = DirectCast(ht(cell), Hashtable)
-        If b.Contains(key) Then
-            b(key) = val
+        Dim cellValues As Hashtable = DirectCast(ht(cell), Hashtable)
+        If cellValues.Contains(key) Then
+            cellValues(key) = val
         Else
-            b.Add(key, val)
+            cellValues.Add(key, val)
         End If
     End Sub
 
@@ -291,11 +289,11 @@ Partial Public Class Grid
         End While
     End Sub
 
-    Public Sub RemoveRows(ByVal rowsToRemoved As ArrayList, ByVal raiseTagRemoveEvent As Boolean, ByVal deleteCells As Boolean)
+    Public Sub RemoveRows(ByVal rowsToRemove As ArrayList, ByVal raiseTagRemoveEvent As Boolean, ByVal deleteCells As Boolean)
         Dim cells As New ArrayList
 
         If Not deleteCells Then ' just clear the value
-            For Each row As GridRow In rowsToRemoved
+            For Each row As GridRow In rowsToRemove
                 cells.AddRange(row.Cells)
             Next
             Me.RemoveCells(cells, raiseTagRemoveEvent)
@@ -305,7 +303,7 @@ Partial Public Class Grid
         ' Deleting
         Dim removedTags As New Hashtable
         Dim removedIds As New ArrayList
-        For Each row As GridRow In rowsToRemoved
+        For Each row As GridRow In rowsToRemove
             For Each cell As GridCell In row.Cells
                 ' Only root cells with both a top and a bottom border contribute their tags
                 ' and id.
@@ -333,18 +331,18 @@ Partial Public Class Grid
                 ' which takes over the value and RowSpan - 1. For example, a root with RowSpan
                 ' 3 leaves a new root with RowSpan 2.
                 If cell.SpannedBy Is cell AndAlso cell.RowSpan > 1 Then
-                    Dim cells2 As ArrayList = Me.GetSpannedCells(cell.ColumnIndex, cell.RowIndex, 1, 1)
-                    Dim cell4 As GridCell = Me.GetCell(cell.RowIndex + 1, cell.ColumnIndex)
-                    For Each cell3 As GridCell In cells2
-                        UpdateNewValueHashtable(ht, cell3, "spannedby", cell4)
-                        UpdateNewValueHashtable(ht, cell4, "value", cell.StringValue)
+                    Dim spannedCells As ArrayList = Me.GetSpannedCells(cell.ColumnIndex, cell.RowIndex, 1, 1)
+                    Dim newRoot As GridCell = Me.GetCell(cell.RowIndex + 1, cell.ColumnIndex)
+                    For Each spannedCell As GridCell In spannedCells
+                        UpdateNewValueHashtable(ht, spannedCell, "spannedby", newRoot)
+                        UpdateNewValueHashtable(ht, newRoot, "value", cell.StringValue)
                     Next
-                    UpdateNewValueHashtable(ht, cell4, "rowspan", cell.RowSpan - 1)
-                    UpdateNewValueHashtable(ht, cell4, "cellspan", cell.CellSpan)
+                    UpdateNewValueHashtable(ht, newRoot, "rowspan", cell.RowSpan - 1)
+                    UpdateNewValueHashtable(ht, newRoot, "cellspan", cell.CellSpan)
 
-                    ' cell4.SpannedBy still returns the old root here, because ht has not been
+                    ' newRoot.SpannedBy still returns the old root here, because ht has not been
                     ' applied yet.
-                    UpdateNewValueHashtable(ht, cell4.SpannedBy, "rowspan", cell4.SpannedBy.RowSpan - 1)
+                    UpdateNewValueHashtable(ht, newRoot.SpannedBy, "rowspan", newRoot.SpannedBy.RowSpan - 1)
                 Else
                     ' The root's rowspan is overwritten, not added to. If a merge covers three
                     ' columns of this row, all three cells write the same RowSpan - 1, so the
@@ -355,7 +353,7 @@ Partial Public Class Grid
             ProcessNewValueHT(ht)
 
             ' Rows are removed by object, not by index, so the index shift after each removal
-            ' does not affect the remaining entries of rowsToRemoved.
+            ' does not affect the remaining entries of rowsToRemove.
             Me.Rows.Remove(row)
             If AttributeType.HasAttribute(row.Attributes, "id") Then
                 removedIds.Add(AttributeType.GetAttributeValue(row.Attributes, "id"))
@@ -368,11 +366,11 @@ Partial Public Class Grid
         End If
     End Sub
 
-    Public Sub RemoveColumns(ByVal colsToRemoved As ArrayList, ByVal raiseTagRemoveEvent As Boolean, ByVal deleteCells As Boolean)
+    Public Sub RemoveColumns(ByVal colsToRemove As ArrayList, ByVal raiseTagRemoveEvent As Boolean, ByVal deleteCells As Boolean)
         Dim cells As New ArrayList
 
         If Not deleteCells Then ' just clear the value
-            For Each col As GridColumn In colsToRemoved
+            For Each col As GridColumn In colsToRemove
                 cells.AddRange(col.GetCells())
             Next
             Me.RemoveCells(cells, raiseTagRemoveEvent)
@@ -382,7 +380,7 @@ Partial Public Class Grid
         ' Deleting
         Dim removedTags As New Hashtable
         Dim removedIds As New ArrayList
-        For Each col As GridColumn In colsToRemoved
+        For Each col As GridColumn In colsToRemove
             For Each row As GridRow In Me.Rows
                 Dim cell As GridCell = row.Cells(col.Index)
                 ' Section header cells never contribute tags or ids when columns are deleted.
@@ -409,16 +407,16 @@ Partial Public Class Grid
                 ' continues into the next column. That neighbour becomes the new root with
                 ' CellSpan - 1.
                 If Not cell.Border.Right AndAlso cell.SpannedBy Is cell Then
-                    Dim cells2 As ArrayList = Me.GetSpannedCells(cell.ColumnIndex, cell.RowIndex, 1, 1)
-                    Dim cell4 As GridCell = Me.GetCell(cell.RowIndex, cell.ColumnIndex + 1)
-                    For Each cell3 As GridCell In cells2
-                        UpdateNewValueHashtable(ht, cell3, "spannedby", cell4)
-                        UpdateNewValueHashtable(ht, cell4, "value", cell.StringValue)
+                    Dim spannedCells As ArrayList = Me.GetSpannedCells(cell.ColumnIndex, cell.RowIndex, 1, 1)
+                    Dim newRoot As GridCell = Me.GetCell(cell.RowIndex, cell.ColumnIndex + 1)
+                    For Each spannedCell As GridCell In spannedCells
+                        UpdateNewValueHashtable(ht, spannedCell, "spannedby", newRoot)
+                        UpdateNewValueHashtable(ht, newRoot, "value", cell.StringValue)
                     Next
-                    UpdateNewValueHashtable(ht, cell4, "rowspan", cell.RowSpan)
-                    UpdateNewValueHashtable(ht, cell4, "cellspan", cell.CellSpan - 1)
+                    UpdateNewValueHashtable(ht, newRoot, "rowspan", cell.RowSpan)
+                    UpdateNewValueHashtable(ht, newRoot, "cellspan", cell.CellSpan - 1)
 
-                    UpdateNewValueHashtable(ht, cell4.SpannedBy, "cellspan", cell4.SpannedBy.CellSpan - 1)
+                    UpdateNewValueHashtable(ht, newRoot.SpannedBy, "cellspan", newRoot.SpannedBy.CellSpan - 1)
                 Else
                     ' Overwriting, not accumulating, keeps the decrement at one column per
                     ' root, even when the merge covers several rows of this column.
@@ -580,7 +578,7 @@ Partial Public Class Grid
         End If
 
         'Construct Result
-        Dim GridRowRow As RowControl
+        Dim layoutRowControl As RowControl
         Dim layoutRow As GridRow
         ' Rows are grouped into sections that are split at section header rows. A section's
         ' rows are kept only if one of its cells has a value. Header rows themselves are never
@@ -603,36 +601,36 @@ Partial Public Class Grid
 
             If Not layoutRow.IsSectionHeader Then
                 Dim validCol As ArrayList = New ArrayList
-                Dim gridcol As GridCell
+                Dim cell As GridCell
                 Dim j As Integer
                 For j = 0 To latestColumn
-                    gridcol = Me.GetCell(i, j)
+                    cell = Me.GetCell(i, j)
                     ' Covered cells are not emitted, but their value still marks the section
                     ' as non-empty.
-                    If gridcol.SpannedBy IsNot gridcol Then
+                    If cell.SpannedBy IsNot cell Then
                         GoTo SkipColumn
                     End If
                     If getSelectedOnly Then
                         ' With getSelectedOnly, a root cell is emitted if it, its row or its
                         ' column is selected.
-                        If (gridcol.Selected OrElse _
-                         gridcol.Row.Selected OrElse _
-                         gridcol.Column.Selected) Then
-                            validCol.Add(gridcol.GetColumnControl)
+                        If (cell.Selected OrElse _
+                         cell.Row.Selected OrElse _
+                         cell.Column.Selected) Then
+                            validCol.Add(cell.GetColumnControl)
                         End If
                     Else
-                        validCol.Add(gridcol.GetColumnControl)
+                        validCol.Add(cell.GetColumnControl)
                     End If
 SkipColumn:
-                    If gridcol.StringValue <> "" Then
+                    If cell.StringValue <> "" Then
                         skip = False
                     End If
                 Next
                 ' A row that has no emitted cells is left out entirely.
                 If validCol.Count > 0 Then
-                    GridRowRow = layoutRow.GetRowControl()
-                    GridRowRow.Cell = DirectCast(validCol.ToArray(GetType(ColumnControl)), ColumnControl())
-                    rows.Add(GridRowRow)
+                    layoutRowControl = layoutRow.GetRowControl()
+                    layoutRowControl.Cell = DirectCast(validCol.ToArray(GetType(ColumnControl)), ColumnControl())
+                    rows.Add(layoutRowControl)
                 End If
             End If
         Next
