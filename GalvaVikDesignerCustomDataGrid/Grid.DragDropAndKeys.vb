@@ -171,8 +171,8 @@ Partial Public Class Grid
                         ' of the drop area. Example: a block grabbed one row and two columns from
                         ' its top-left has offset (1, 2), so over row 10, column 5 the drop area
                         ' starts at row 9, column 3.
-                        Dim dragCell As GridCell = Me.GetCell(infoUnderMouse.RowIndex - Me._draggingCellOffset.X, infoUnderMouse.ColumnIndex - Me._draggingCellOffset.Y) 'gets the top/left cell we are dragging over
-                        Dim dragEndCell As GridCell = Me.GetCell(Me._dragDropCellInfo.TopRowIndexDragging, Me._dragDropCellInfo.LeftColumnIndexDragging) 'gets the top/left cell of the dragged section
+                        Dim dropTopLeftCell As GridCell = Me.GetCell(infoUnderMouse.RowIndex - Me._draggingCellOffset.X, infoUnderMouse.ColumnIndex - Me._draggingCellOffset.Y) 'gets the top/left cell we are dragging over
+                        Dim draggedTopLeftCell As GridCell = Me.GetCell(Me._dragDropCellInfo.TopRowIndexDragging, Me._dragDropCellInfo.LeftColumnIndexDragging) 'gets the top/left cell of the dragged section
                         e.Effect = DragDropEffects.Move
 
                         Me._dragDropCellInfo.TopRowIndexToDrop = infoUnderMouse.RowIndex - Me._draggingCellOffset.X
@@ -185,18 +185,18 @@ Partial Public Class Grid
                         ' Exit Sub inside the Try still runs the Finally. An exception is
                         ' swallowed and leaves the effect as it was set before it.
                         Try
-                            If dragCell Is Nothing Then 'invalid drop location
+                            If dropTopLeftCell Is Nothing Then 'invalid drop location
                                 e.Effect = DragDropEffects.None
                                 Exit Sub
                             End If
 
                             'dragging on the same cell... do nothing
-                            If dragCell Is dragEndCell Then
+                            If dropTopLeftCell Is draggedTopLeftCell Then
                                 e.Effect = DragDropEffects.None
                                 Exit Sub
                             End If
 
-                            If Me.GetCellSection(dragEndCell) <> Me.GetCellSection(dragCell) Then
+                            If Me.GetCellSection(draggedTopLeftCell) <> Me.GetCellSection(dropTopLeftCell) Then
                                 e.Effect = DragDropEffects.None
                                 Exit Sub
                             End If
