@@ -544,7 +544,7 @@ Partial Public Class Grid
         Dim ci As Integer
         Dim x As Integer
         Dim y As Integer
-        Dim currentTempRowArray As GridCell()
+        Dim sourceRowCells As GridCell()
         Dim targetCell As GridCell
 
         Dim gentagsList As New ArrayList
@@ -553,8 +553,8 @@ Partial Public Class Grid
         ' sourceRows holds one ArrayList of GridCell per source row. The target block at toCell
         ' must already have as many rows, and as many columns as each source row.
         For r = 0 To sourceRows.Count - 1
-            currentTempRowArray = DirectCast(sourceRows(r), ArrayList).ToArray(GetType(GridCell))
-            For ci = 0 To currentTempRowArray.Length - 1
+            sourceRowCells = DirectCast(sourceRows(r), ArrayList).ToArray(GetType(GridCell))
+            For ci = 0 To sourceRowCells.Length - 1
                 y = r + toCell.RowIndex
                 x = ci + toCell.ColumnIndex
                 targetCell = GetCell(y, x)
@@ -568,7 +568,7 @@ Partial Public Class Grid
                         removedAttributesId.Add(AttributeType.GetAttributeValue(targetCell.Attributes, "id"))
                     End If
                 End If
-                targetCell.SetColumnControl(currentTempRowArray(ci).GetColumnControl())
+                targetCell.SetColumnControl(sourceRowCells(ci).GetColumnControl())
             Next
         Next
 
@@ -704,21 +704,21 @@ Partial Public Class Grid
                     Dim scriptList() As String = endCell.FormattedValueArray()
                     Dim source As DesignerUI.IDragNDropObject = DirectCast(itemsDragged.Tag, DesignerUI.IDragNDropObject)
                     'drop box and obain the content in the html foramt
-                    Dim ee As DropEventArgs = New DropEventArgs(itemsDragged, GetCellSection(endCell))
+                    Dim dropArgs As DropEventArgs = New DropEventArgs(itemsDragged, GetCellSection(endCell))
 
                     ' NewControlDropping handlers return markup in HTMLReturn. Element 0 goes
                     ' into the target cell, and each further element goes into the next cell
                     ' to the right.
-                    RaiseEvent NewControlDropping(ee)
-                    If Not ee.HTMLReturn Is Nothing AndAlso ee.HTMLReturn.Length > 0 Then
-                        Dim htmlContent As String = ee.HTMLReturn(0)
+                    RaiseEvent NewControlDropping(dropArgs)
+                    If Not dropArgs.HTMLReturn Is Nothing AndAlso dropArgs.HTMLReturn.Length > 0 Then
+                        Dim htmlContent As String = dropArgs.HTMLReturn(0)
                         If htmlContent <> "" Then
                             ' update the page prolog/epilog (if any)
-                            If ee.PrologVal.Trim() <> "" Then
-                                Me.LayoutManager.DataLayout.Prolog.Value = ee.PrologVal
+                            If dropArgs.PrologVal.Trim() <> "" Then
+                                Me.LayoutManager.DataLayout.Prolog.Value = dropArgs.PrologVal
                             End If
-                            If ee.EpilogVal.Trim() <> "" Then
-                                Me.LayoutManager.DataLayout.Epilog.Value = ee.EpilogVal
+                            If dropArgs.EpilogVal.Trim() <> "" Then
+                                Me.LayoutManager.DataLayout.Epilog.Value = dropArgs.EpilogVal
                             End If
 
                             'get the string before inserting to cell
@@ -741,16 +741,16 @@ Partial Public Class Grid
                             ' contained in the current supanned cell
                             Dim currentCol As Integer, spannedCellList As ArrayList
                             Dim ptrLastSpannedCell As GridCell, currentSpannedCell As GridCell, tempScript As String
-                            If ee.HTMLReturn.Length > 1 Then
+                            If dropArgs.HTMLReturn.Length > 1 Then
                                 currentCol = endCell.ColumnIndex
                                 Dim i As Integer
-                                For i = 1 To ee.HTMLReturn.Length - 1
+                                For i = 1 To dropArgs.HTMLReturn.Length - 1
                                     ' With size 1 x 1 this returns the cells of the span
                                     ' holding currentCol. Its last cell marks the span's right
                                     ' edge, and the next column starts the following cell.
                                     spannedCellList = Me.GetSpannedCells(currentCol, endCell.SpannedBy.RowIndex, 1, 1)
                                     ptrLastSpannedCell = DirectCast(spannedCellList(spannedCellList.Count - 1), GridCell)
-                                    tempScript = ee.HTMLReturn(i)
+                                    tempScript = dropArgs.HTMLReturn(i)
                                     ' When that edge is the last column, a column is added on
                                     ' the right so the next element gets its own cell.
                                     If ptrLastSpannedCell.ColumnIndex = ColumnCount - 1 Then
