@@ -291,13 +291,13 @@ Public Class ComponentDefinition
         New ComponentAttributeGroup(subComponentAttributeGroups.Count - 1) {}
 
         Dim enumer As IEnumerator = subComponentAttributeGroups.Keys.GetEnumerator()
-        Dim cnt As Integer = 0
+        Dim index As Integer = 0
 
         While (enumer.MoveNext())
             Dim compositorName As String = _
             CType(enumer.Current, String)
-            compositors(cnt) = CType(subComponentAttributeGroups.Item(compositorName), ComponentAttributeGroup)
-            cnt = cnt + 1
+            compositors(index) = CType(subComponentAttributeGroups.Item(compositorName), ComponentAttributeGroup)
+            index = index + 1
         End While
 
         Return compositors
@@ -406,13 +406,13 @@ Public Class ComponentDefinition
         'Does one need to lock the document as the document is being modified
         'While selecting the Compositor
         Dim compositors As IList
-        Dim cdi As DictionaryEntry ' Compositor Dictionary Enumerator
+        Dim compositorInfo As DictionaryEntry
 
         'If queryAttributes Is nothing then return all the Compositors
         If queryAttributes Is Nothing Then
             compositors = New ArrayList(subComponentAttributeGroups.Count)
-            For Each cdi In subComponentAttributeGroups
-                compositors.Add(cdi.Value)
+            For Each compositorInfo In subComponentAttributeGroups
+                compositors.Add(compositorInfo.Value)
             Next
             Return compositors
         End If
@@ -420,27 +420,27 @@ Public Class ComponentDefinition
 
         compositors = New ArrayList(0)
 
-        For Each cdi In subComponentAttributeGroups
-            componentGroup = CType(cdi.Value, ComponentAttributeGroup)
+        For Each compositorInfo In subComponentAttributeGroups
+            componentGroup = CType(compositorInfo.Value, ComponentAttributeGroup)
             ' Each Compositor has to be verified against the list of the attributes
             Dim matchAll As Boolean = True
 
             ' Each pair is checked against attributes first and pass-through properties
             ' second. A stored value of Nothing counts as a match, a name found in neither
             ' place rejects the compositor, and values compare by exact, case-sensitive text.
-            For Each myCDFEntry As ComponentDefinitionTypes.NameValuePair In queryAttributes
-                If componentGroup.IsAttributePresent(myCDFEntry.Name) Then
-                    Dim componentGroupVal As String = componentGroup.GetAttribute(myCDFEntry.Name)
+            For Each queryAttribute As ComponentDefinitionTypes.NameValuePair In queryAttributes
+                If componentGroup.IsAttributePresent(queryAttribute.Name) Then
+                    Dim componentGroupVal As String = componentGroup.GetAttribute(queryAttribute.Name)
                     If Not componentGroupVal Is Nothing Then
-                        If Not componentGroupVal.Equals(myCDFEntry.Value) Then
+                        If Not componentGroupVal.Equals(queryAttribute.Value) Then
                             matchAll = False
                             Exit For
                         End If
                     End If
-                ElseIf componentGroup.IsPropertyExists(myCDFEntry.Name, False) Then
-                    Dim propertyVal As String = componentGroup.GetProperty(myCDFEntry.Name, False).Value
+                ElseIf componentGroup.IsPropertyExists(queryAttribute.Name, False) Then
+                    Dim propertyVal As String = componentGroup.GetProperty(queryAttribute.Name, False).Value
                     If Not propertyVal Is Nothing Then
-                        If Not propertyVal.Equals(myCDFEntry.Value) Then
+                        If Not propertyVal.Equals(queryAttribute.Value) Then
                             matchAll = False
                             Exit For
                         End If
@@ -570,13 +570,13 @@ Public Class ComponentDefinition
         Dim cdfDoc As XmlDocument = New XmlDocument()
         cdfDoc.LoadXml(xmlStr)
 
-        Dim tmpN As Xml.XmlNode
+        Dim node As Xml.XmlNode
         Dim oCreateControlDef As ComponentDefinition = Nothing
 
         'add xml declaration before writing
-        For Each tmpN In cdfDoc.ChildNodes
-            If tmpN.NodeType = XmlNodeType.XmlDeclaration Then
-                cdfDoc.RemoveChild(tmpN)
+        For Each node In cdfDoc.ChildNodes
+            If node.NodeType = XmlNodeType.XmlDeclaration Then
+                cdfDoc.RemoveChild(node)
                 cdfDoc.InsertBefore(cdfDoc.CreateXmlDeclaration("1.0", "UTF-8", "no"), cdfDoc.DocumentElement)
                 Exit For
             End If
@@ -598,18 +598,18 @@ Public Class ComponentDefinition
         ' Validation and deserialization each need their own reader over a fresh MemoryStream
         ' because a reader cannot be rewound. A document that fails validation throws before
         ' any field of this instance changes.
-        Dim xmlStr As XmlTextReader
+        Dim cdfReader As XmlTextReader
         'Read the Component Def from the given XML string into the Class Members
 
         memStream = New MemoryStream(xmlBuffer)
-        xmlStr = New XmlTextReader(memStream)
-        validateCdf(xmlStr)
-        xmlStr.Close()
+        cdfReader = New XmlTextReader(memStream)
+        validateCdf(cdfReader)
+        cdfReader.Close()
         memStream.Close()
         memStream = New MemoryStream(xmlBuffer)
-        xmlStr = New XmlTextReader(memStream)
-        readCdf(xmlStr, False)
-        xmlStr.Close()
+        cdfReader = New XmlTextReader(memStream)
+        readCdf(cdfReader, False)
+        cdfReader.Close()
         memStream.Close()
         initializeFromXmlDef()
         ' The result is always an empty string; failures are reported only by exception.
@@ -681,10 +681,10 @@ Public Class ComponentDefinition
     ' <summary> Returns the page definition in the form of XML </summary>
     Public Function GetPageDefinition() As String
         If Not xmlComponentDefinition Is Nothing AndAlso Not xmlComponentDefinition.PageDefinition Is Nothing Then
-            Dim tmpString As String = xmlComponentDefinition.PageDefinition
-            tmpString = tmpString.Replace("<![CDATA[", "")
-            tmpString = tmpString.Replace("]]>", "")
-            Return tmpString
+            Dim pageDefinition As String = xmlComponentDefinition.PageDefinition
+            pageDefinition = pageDefinition.Replace("<![CDATA[", "")
+            pageDefinition = pageDefinition.Replace("]]>", "")
+            Return pageDefinition
         End If
         Return Nothing
     End Function
@@ -805,11 +805,11 @@ Public Class ComponentDefinition
 
         For Each panelButtonAttributeGroup In subComponentAttributeGroups.Values
             If panelButtonAttributeGroup.GetAttribute("Type") = "ImageButton" AndAlso panelButtonAttributeGroup.GetAttribute("InsideControl") = panelControlName AndAlso Not panelButtonAttributeGroup.IsPropertyExists("ControlToUpdate", False) Then
-                Dim tempInsideItemTemplate As Boolean = False
+                Dim insideItemTemplate As Boolean = False
                 If panelButtonAttributeGroup.IsAttributePresent("InsideItemTemplate") Then
-                    tempInsideItemTemplate = Boolean.Parse(panelButtonAttributeGroup.GetAttribute("InsideItemTemplate"))
+                    insideItemTemplate = Boolean.Parse(panelButtonAttributeGroup.GetAttribute("InsideItemTemplate"))
                 End If
-                If tempInsideItemTemplate = False Then
+                If insideItemTemplate = False Then
                     lstPanelButtons.Add(panelButtonAttributeGroup)
                 End If
             End If
@@ -829,11 +829,11 @@ Public Class ComponentDefinition
 
         For Each rowButtonAttributeGroup In subComponentAttributeGroups.Values
             If rowButtonAttributeGroup.GetAttribute("Type") = "ImageButton" AndAlso rowButtonAttributeGroup.GetAttribute("InsideControl") = panelControlName AndAlso Not rowButtonAttributeGroup.IsPropertyExists("ControlToUpdate", False) Then
-                Dim tempInsideItemTemplate As Boolean = False
+                Dim insideItemTemplate As Boolean = False
                 If rowButtonAttributeGroup.IsAttributePresent("InsideItemTemplate") Then
-                    tempInsideItemTemplate = Boolean.Parse(rowButtonAttributeGroup.GetAttribute("InsideItemTemplate"))
+                    insideItemTemplate = Boolean.Parse(rowButtonAttributeGroup.GetAttribute("InsideItemTemplate"))
                 End If
-                If tempInsideItemTemplate = True Then
+                If insideItemTemplate = True Then
                     lstRowButtons.Add(rowButtonAttributeGroup)
                 End If
             End If
@@ -993,10 +993,10 @@ Public Class ComponentDefinition
 #End Region
     Public Function GetLayoutDefinition() As String
         If Not xmlComponentDefinition Is Nothing AndAlso Not xmlComponentDefinition.LayoutDefinition Is Nothing Then
-            Dim tmpString As String = xmlComponentDefinition.LayoutDefinition
-            tmpString = tmpString.Replace("<![CDATA[", "")
-            tmpString = tmpString.Replace("]]>", "")
-            Return tmpString
+            Dim layoutDefinition As String = xmlComponentDefinition.LayoutDefinition
+            layoutDefinition = layoutDefinition.Replace("<![CDATA[", "")
+            layoutDefinition = layoutDefinition.Replace("]]>", "")
+            Return layoutDefinition
         End If
         Return Nothing
     End Function
