@@ -313,10 +313,8 @@ Public Class ComponentAttributeGroup
     End Property
 
     Public Function GetAttribute(ByVal name As String) As String
-        Dim retVal As String
         If IsAttributePresent(name) = True Then
-            retVal = CStr(attributes.Item(name))
-            Return retVal
+            Return CStr(attributes.Item(name))
         Else
             Dim msg As String
             ' CStr turns a missing Name into "", so the message still builds. The file path comes

@@ -489,8 +489,7 @@ Public Class ComponentDefinition
     ''' appear. Without a stored path XPathDocument throws ArgumentNullException.
     ''' </summary>
     Public Function ToXPathDocument() As XPathDocument
-        Dim newXpath As New XPathDocument(myCdfPath)
-        Return newXpath
+        Return New XPathDocument(myCdfPath)
     End Function
 
     ''' <summary>
@@ -1008,15 +1007,13 @@ Public Class ComponentDefinition
     ''' </summary>
     Public Function GetVersion() As Version
         Try
-            Dim cdfVersion As Version
             Dim versionStr As String
             If Not xmlComponentDefinition Is Nothing Then
                 versionStr = xmlComponentDefinition.Version
                 If versionStr.Split("."c).Length = 2 Then
                     versionStr &= ".0"
                 End If
-                cdfVersion = New Version(versionStr)
-                Return cdfVersion
+                Return New Version(versionStr)
             End If
         Catch ex As Exception
             Throw New ArgumentException("Incorrect version for the current page")
@@ -1147,9 +1144,7 @@ Public Class ComponentDefinition
         Dim compAttrGrp As ComponentAttributeGroup = _
           CType(subComponentAttributeGroups.Item(compositorName), ComponentAttributeGroup)
 
-        Dim attributeValue As String = compAttrGrp.GetAttribute(attributeName)
-
-        Return attributeValue
+        Return compAttrGrp.GetAttribute(attributeName)
     End Function
 
     Public Function GetCompositorPassthroughAttribute(ByVal compositorName As String, _
@@ -1161,9 +1156,7 @@ Public Class ComponentDefinition
         Dim compAttrGrp As ComponentAttributeGroup = _
           CType(subComponentAttributeGroups.Item(compositorName), ComponentAttributeGroup)
 
-        Dim attributeValue As String = compAttrGrp.GetProperty(attributeName, False).Value
-
-        Return attributeValue
+        Return compAttrGrp.GetProperty(attributeName, False).Value
     End Function
 
     ''' <summary>
@@ -1352,8 +1345,7 @@ Public Class ComponentDefinition
 
     Public Function UpdateSelfAttribute(ByVal attributeName As String, ByVal attributeValue As String) As Boolean
         'Update the  attribute in the Self
-        Dim retVal As Boolean = selfAttributeGroup.UpdateAttribute(attributeName, attributeValue)
-        Return retVal
+        Return selfAttributeGroup.UpdateAttribute(attributeName, attributeValue)
     End Function
 
     Public Function CreateOrUpdateCompositorAttribute(ByVal compositorName As String, ByVal attributeName As String, ByVal attributeValue As String) As Boolean
