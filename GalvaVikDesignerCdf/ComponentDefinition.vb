@@ -517,7 +517,6 @@ Public Class ComponentDefinition
         Dim cdfReader As XmlTextReader = Nothing
         Dim strReader As StringReader
 
-        Dim pageDef As String = GetPageDefinition()
         Dim myXmlComponentDefinition As Cdf.Generated.ComponentDefinition
         Dim serializer As XmlSerializer
         Dim retComDef As ComponentDefinition
@@ -570,7 +569,7 @@ Public Class ComponentDefinition
         cdfDoc.LoadXml(xmlStr)
 
         Dim node As Xml.XmlNode
-        Dim oCreateControlDef As ComponentDefinition = Nothing
+        Dim reloadedDefinition As ComponentDefinition = Nothing
 
         'add xml declaration before writing
         For Each node In cdfDoc.ChildNodes
@@ -583,12 +582,12 @@ Public Class ComponentDefinition
 
         SharedUtils.WriteXmlFile(filePath, cdfDoc)
 
-        oCreateControlDef = Nothing
-        'retrieve Create Control Def
+        reloadedDefinition = Nothing
+        'read the written file back
         If File.Exists(filePath) Then
             ' Loading the file just written through the path constructor makes a save that
             ' produced unreadable XML throw here, not at the next open.
-            oCreateControlDef = New ComponentDefinition(filePath)
+            reloadedDefinition = New ComponentDefinition(filePath)
         End If
     End Sub
 
@@ -924,7 +923,6 @@ Public Class ComponentDefinition
     ''' </summary>
     Public Function GetFilter(ByVal panelControlName As String, ByVal fieldName As String, ByVal filterOperator As String) As ComponentAttributeGroup
 
-        Dim lstFilters As New ArrayList
         Dim filterAttributeGroup As ComponentAttributeGroup
         If panelControlName = "" Then
             Return Nothing
