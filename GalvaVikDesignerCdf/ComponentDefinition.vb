@@ -291,13 +291,13 @@ Public Class ComponentDefinition
         New ComponentAttributeGroup(subComponentAttributeGroups.Count - 1) {}
 
         Dim enumer As IEnumerator = subComponentAttributeGroups.Keys.GetEnumerator()
-        Dim cnt As Integer = 0
+        Dim index As Integer = 0
 
         While (enumer.MoveNext())
             Dim compositorName As String = _
             CType(enumer.Current, String)
-            compositors(cnt) = CType(subComponentAttributeGroups.Item(compositorName), ComponentAttributeGroup)
-            cnt = cnt + 1
+            compositors(index) = CType(subComponentAttributeGroups.Item(compositorName), ComponentAttributeGroup)
+            index = index + 1
         End While
 
         Return compositors
@@ -406,13 +406,13 @@ Public Class ComponentDefinition
         'Does one need to lock the document as the document is being modified
         'While selecting the Compositor
         Dim compositors As IList
-        Dim cdi As DictionaryEntry ' Compositor Dictionary Enumerator
+        Dim compositorInfo As DictionaryEntry
 
         'If queryAttributes Is nothing then return all the Compositors
         If queryAttributes Is Nothing Then
             compositors = New ArrayList(subComponentAttributeGroups.Count)
-            For Each cdi In subComponentAttributeGroups
-                compositors.Add(cdi.Value)
+            For Each compositorInfo In subComponentAttributeGroups
+                compositors.Add(compositorInfo.Value)
             Next
             Return compositors
         End If
@@ -420,27 +420,27 @@ Public Class ComponentDefinition
 
         compositors = New ArrayList(0)
 
-        For Each cdi In subComponentAttributeGroups
-            componentGroup = CType(cdi.Value, ComponentAttributeGroup)
+        For Each compositorInfo In subComponentAttributeGroups
+            componentGroup = CType(compositorInfo.Value, ComponentAttributeGroup)
             ' Each Compositor has to be verified against the list of the attributes
             Dim matchAll As Boolean = True
 
             ' Each pair is checked against attributes first and pass-through properties
             ' second. A stored value of Nothing counts as a match, a name found in neither
             ' place rejects the compositor, and values compare by exact, case-sensitive text.
-            For Each myCDFEntry As ComponentDefinitionTypes.NameValuePair In queryAttributes
-                If componentGroup.IsAttributePresent(myCDFEntry.Name) Then
-                    Dim componentGroupVal As String = componentGroup.GetAttribute(myCDFEntry.Name)
+            For Each queryAttribute As ComponentDefinitionTypes.NameValuePair In queryAttributes
+                If componentGroup.IsAttributePresent(queryAttribute.Name) Then
+                    Dim componentGroupVal As String = componentGroup.GetAttribute(queryAttribute.Name)
                     If Not componentGroupVal Is Nothing Then
-                        If Not componentGroupVal.Equals(myCDFEntry.Value) Then
+                        If Not componentGroupVal.Equals(queryAttribute.Value) Then
                             matchAll = False
                             Exit For
                         End If
                     End If
-                ElseIf componentGroup.IsPropertyExists(myCDFEntry.Name, False) Then
-                    Dim propertyVal As String = componentGroup.GetProperty(myCDFEntry.Name, False).Value
+                ElseIf componentGroup.IsPropertyExists(queryAttribute.Name, False) Then
+                    Dim propertyVal As String = componentGroup.GetProperty(queryAttribute.Name, False).Value
                     If Not propertyVal Is Nothing Then
-                        If Not propertyVal.Equals(myCDFEntry.Value) Then
+                        If Not propertyVal.Equals(queryAttribute.Value) Then
                             matchAll = False
                             Exit For
                         End If
@@ -489,8 +489,7 @@ Public Class ComponentDefinition
     ''' appear. Without a stored path XPathDocument throws ArgumentNullException.
     ''' </summary>
     Public Function ToXPathDocument() As XPathDocument
-        Dim newXpath As New XPathDocument(myCdfPath)
-        Return newXpath
+        Return New XPathDocument(myCdfPath)
     End Function
 
     ''' <summary>
@@ -518,7 +517,6 @@ Public Class ComponentDefinition
         Dim cdfReader As XmlTextReader = Nothing
         Dim strReader As StringReader
 
-        Dim pageDef As String = GetPageDefinition()
         Dim myXmlComponentDefinition As Cdf.Generated.ComponentDefinition
         Dim serializer As XmlSerializer
         Dim retComDef As ComponentDefinition
@@ -570,13 +568,13 @@ Public Class ComponentDefinition
         Dim cdfDoc As XmlDocument = New XmlDocument()
         cdfDoc.LoadXml(xmlStr)
 
-        Dim tmpN As Xml.XmlNode
-        Dim oCreateControlDef As ComponentDefinition = Nothing
+        Dim node As Xml.XmlNode
+        Dim reloadedDefinition As ComponentDefinition = Nothing
 
         'add xml declaration before writing
-        For Each tmpN In cdfDoc.ChildNodes
-            If tmpN.NodeType = XmlNodeType.XmlDeclaration Then
-                cdfDoc.RemoveChild(tmpN)
+        For Each node In cdfDoc.ChildNodes
+            If node.NodeType = XmlNodeType.XmlDeclaration Then
+                cdfDoc.RemoveChild(node)
                 cdfDoc.InsertBefore(cdfDoc.CreateXmlDeclaration("1.0", "UTF-8", "no"), cdfDoc.DocumentElement)
                 Exit For
             End If
@@ -584,12 +582,12 @@ Public Class ComponentDefinition
 
         SharedUtils.WriteXmlFile(filePath, cdfDoc)
 
-        oCreateControlDef = Nothing
-        'retrieve Create Control Def
+        reloadedDefinition = Nothing
+        'read the written file back
         If File.Exists(filePath) Then
             ' Loading the file just written through the path constructor makes a save that
             ' produced unreadable XML throw here, not at the next open.
-            oCreateControlDef = New ComponentDefinition(filePath)
+            reloadedDefinition = New ComponentDefinition(filePath)
         End If
     End Sub
 
@@ -598,18 +596,18 @@ Public Class ComponentDefinition
         ' Validation and deserialization each need their own reader over a fresh MemoryStream
         ' because a reader cannot be rewound. A document that fails validation throws before
         ' any field of this instance changes.
-        Dim xmlStr As XmlTextReader
+        Dim cdfReader As XmlTextReader
         'Read the Component Def from the given XML string into the Class Members
 
         memStream = New MemoryStream(xmlBuffer)
-        xmlStr = New XmlTextReader(memStream)
-        validateCdf(xmlStr)
-        xmlStr.Close()
+        cdfReader = New XmlTextReader(memStream)
+        validateCdf(cdfReader)
+        cdfReader.Close()
         memStream.Close()
         memStream = New MemoryStream(xmlBuffer)
-        xmlStr = New XmlTextReader(memStream)
-        readCdf(xmlStr, False)
-        xmlStr.Close()
+        cdfReader = New XmlTextReader(memStream)
+        readCdf(cdfReader, False)
+        cdfReader.Close()
         memStream.Close()
         initializeFromXmlDef()
         ' The result is always an empty string; failures are reported only by exception.
@@ -681,10 +679,10 @@ Public Class ComponentDefinition
     ' <summary> Returns the page definition in the form of XML </summary>
     Public Function GetPageDefinition() As String
         If Not xmlComponentDefinition Is Nothing AndAlso Not xmlComponentDefinition.PageDefinition Is Nothing Then
-            Dim tmpString As String = xmlComponentDefinition.PageDefinition
-            tmpString = tmpString.Replace("<![CDATA[", "")
-            tmpString = tmpString.Replace("]]>", "")
-            Return tmpString
+            Dim pageDefinition As String = xmlComponentDefinition.PageDefinition
+            pageDefinition = pageDefinition.Replace("<![CDATA[", "")
+            pageDefinition = pageDefinition.Replace("]]>", "")
+            Return pageDefinition
         End If
         Return Nothing
     End Function
@@ -805,11 +803,11 @@ Public Class ComponentDefinition
 
         For Each panelButtonAttributeGroup In subComponentAttributeGroups.Values
             If panelButtonAttributeGroup.GetAttribute("Type") = "ImageButton" AndAlso panelButtonAttributeGroup.GetAttribute("InsideControl") = panelControlName AndAlso Not panelButtonAttributeGroup.IsPropertyExists("ControlToUpdate", False) Then
-                Dim tempInsideItemTemplate As Boolean = False
+                Dim insideItemTemplate As Boolean = False
                 If panelButtonAttributeGroup.IsAttributePresent("InsideItemTemplate") Then
-                    tempInsideItemTemplate = Boolean.Parse(panelButtonAttributeGroup.GetAttribute("InsideItemTemplate"))
+                    insideItemTemplate = Boolean.Parse(panelButtonAttributeGroup.GetAttribute("InsideItemTemplate"))
                 End If
-                If tempInsideItemTemplate = False Then
+                If insideItemTemplate = False Then
                     lstPanelButtons.Add(panelButtonAttributeGroup)
                 End If
             End If
@@ -829,11 +827,11 @@ Public Class ComponentDefinition
 
         For Each rowButtonAttributeGroup In subComponentAttributeGroups.Values
             If rowButtonAttributeGroup.GetAttribute("Type") = "ImageButton" AndAlso rowButtonAttributeGroup.GetAttribute("InsideControl") = panelControlName AndAlso Not rowButtonAttributeGroup.IsPropertyExists("ControlToUpdate", False) Then
-                Dim tempInsideItemTemplate As Boolean = False
+                Dim insideItemTemplate As Boolean = False
                 If rowButtonAttributeGroup.IsAttributePresent("InsideItemTemplate") Then
-                    tempInsideItemTemplate = Boolean.Parse(rowButtonAttributeGroup.GetAttribute("InsideItemTemplate"))
+                    insideItemTemplate = Boolean.Parse(rowButtonAttributeGroup.GetAttribute("InsideItemTemplate"))
                 End If
-                If tempInsideItemTemplate = True Then
+                If insideItemTemplate = True Then
                     lstRowButtons.Add(rowButtonAttributeGroup)
                 End If
             End If
@@ -925,7 +923,6 @@ Public Class ComponentDefinition
     ''' </summary>
     Public Function GetFilter(ByVal panelControlName As String, ByVal fieldName As String, ByVal filterOperator As String) As ComponentAttributeGroup
 
-        Dim lstFilters As New ArrayList
         Dim filterAttributeGroup As ComponentAttributeGroup
         If panelControlName = "" Then
             Return Nothing
@@ -993,10 +990,10 @@ Public Class ComponentDefinition
 #End Region
     Public Function GetLayoutDefinition() As String
         If Not xmlComponentDefinition Is Nothing AndAlso Not xmlComponentDefinition.LayoutDefinition Is Nothing Then
-            Dim tmpString As String = xmlComponentDefinition.LayoutDefinition
-            tmpString = tmpString.Replace("<![CDATA[", "")
-            tmpString = tmpString.Replace("]]>", "")
-            Return tmpString
+            Dim layoutDefinition As String = xmlComponentDefinition.LayoutDefinition
+            layoutDefinition = layoutDefinition.Replace("<![CDATA[", "")
+            layoutDefinition = layoutDefinition.Replace("]]>", "")
+            Return layoutDefinition
         End If
         Return Nothing
     End Function
@@ -1008,15 +1005,13 @@ Public Class ComponentDefinition
     ''' </summary>
     Public Function GetVersion() As Version
         Try
-            Dim cdfVersion As Version
             Dim versionStr As String
             If Not xmlComponentDefinition Is Nothing Then
                 versionStr = xmlComponentDefinition.Version
                 If versionStr.Split("."c).Length = 2 Then
                     versionStr &= ".0"
                 End If
-                cdfVersion = New Version(versionStr)
-                Return cdfVersion
+                Return New Version(versionStr)
             End If
         Catch ex As Exception
             Throw New ArgumentException("Incorrect version for the current page")
@@ -1147,9 +1142,7 @@ Public Class ComponentDefinition
         Dim compAttrGrp As ComponentAttributeGroup = _
           CType(subComponentAttributeGroups.Item(compositorName), ComponentAttributeGroup)
 
-        Dim attributeValue As String = compAttrGrp.GetAttribute(attributeName)
-
-        Return attributeValue
+        Return compAttrGrp.GetAttribute(attributeName)
     End Function
 
     Public Function GetCompositorPassthroughAttribute(ByVal compositorName As String, _
@@ -1161,9 +1154,7 @@ Public Class ComponentDefinition
         Dim compAttrGrp As ComponentAttributeGroup = _
           CType(subComponentAttributeGroups.Item(compositorName), ComponentAttributeGroup)
 
-        Dim attributeValue As String = compAttrGrp.GetProperty(attributeName, False).Value
-
-        Return attributeValue
+        Return compAttrGrp.GetProperty(attributeName, False).Value
     End Function
 
     ''' <summary>
@@ -1352,8 +1343,7 @@ Public Class ComponentDefinition
 
     Public Function UpdateSelfAttribute(ByVal attributeName As String, ByVal attributeValue As String) As Boolean
         'Update the  attribute in the Self
-        Dim retVal As Boolean = selfAttributeGroup.UpdateAttribute(attributeName, attributeValue)
-        Return retVal
+        Return selfAttributeGroup.UpdateAttribute(attributeName, attributeValue)
     End Function
 
     Public Function CreateOrUpdateCompositorAttribute(ByVal compositorName As String, ByVal attributeName As String, ByVal attributeValue As String) As Boolean
