@@ -34,7 +34,7 @@ Public Class ColumnControl
         End If
     End Sub
 
-    Public Function ClonnedAttributes() As AttributeType()
+    Public Function ClonedAttributes() As AttributeType()
         Return AttributeType.Clone(CellAttributes)
     End Function
 End Class

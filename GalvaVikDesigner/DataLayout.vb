@@ -26,14 +26,14 @@ Public Class DataLayout
                 If Not Row(i) Is Nothing Then
                     copy.Row(i) = New RowControl()
                     copy.Row(i).Section = Row(i).Section
-                    copy.Row(i).RowAttributes = Row(i).ClonnedAttributes()
+                    copy.Row(i).RowAttributes = Row(i).ClonedAttributes()
                     If Not Row(i).Cell Is Nothing Then
                         ReDim copy.Row(i).Cell(Row(i).Cell.Length - 1)
                         For j As Integer = 0 To Row(i).Cell.Length - 1
                             If Not Row(i).Cell(j) Is Nothing Then
                                 copy.Row(i).Cell(j) = New ColumnControl()
                                 copy.Row(i).Cell(j).Value = Row(i).Cell(j).Value
-                                copy.Row(i).Cell(j).CellAttributes = Row(i).Cell(j).ClonnedAttributes()
+                                copy.Row(i).Cell(j).CellAttributes = Row(i).Cell(j).ClonedAttributes()
                             End If
                         Next
                     End If

@@ -84,19 +84,19 @@ Public Structure LayoutSection
     End Property
 
     ''' <summary>
-    ''' Callers get the output of ClonnedAttributes. This structure never hands out the stored
+    ''' Callers get the output of ClonedAttributes. This structure never hands out the stored
     ''' _defaultAttributes array itself.
     ''' </summary>
     Public Function GetClonedDefaultAttributes() As AttributeType()
         Dim colControl As New ColumnControl()
         colControl.CellAttributes = _defaultAttributes
-        Return colControl.ClonnedAttributes()
+        Return colControl.ClonedAttributes()
     End Function
 
     Public Function GetClonedDefaultRowAttributes() As AttributeType()
         Dim row As New RowControl
         row.RowAttributes = _defaultRowAttributes
-        Return row.ClonnedAttributes
+        Return row.ClonedAttributes
     End Function
 
     Public ReadOnly Property SectionHeaderDisplayName() As String

@@ -8,7 +8,7 @@ Public Class RowControl
     <XmlArrayItem("Attribute")> Public RowAttributes() As AttributeType
     <XmlElement("Cell")> Public Cell() As ColumnControl
 
-    Public Function ClonnedAttributes() As AttributeType()
+    Public Function ClonedAttributes() As AttributeType()
         Return AttributeType.Clone(RowAttributes)
     End Function
 End Class

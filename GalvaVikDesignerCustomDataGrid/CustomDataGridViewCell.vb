@@ -491,7 +491,7 @@ Public Class CustomDataGridViewCell
         Else
             Dim colCtrl As ColumnControl = New ColumnControl
             colCtrl.CellAttributes = attributes
-            attributes = colCtrl.ClonnedAttributes()
+            attributes = colCtrl.ClonedAttributes()
             If ignoreSpan Then
                 If AttributeType.HasAttribute(_attributes, "colspan") Then
                     AttributeType.AddOrUpdateAttribute(attributes, "colspan", AttributeType.GetAttributeValue(_attributes, "colspan"))

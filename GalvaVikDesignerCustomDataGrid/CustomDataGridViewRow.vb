@@ -35,7 +35,7 @@ Public Class CustomDataGridViewRow
         Else
             Dim rowCtrl As RowControl = New RowControl
             rowCtrl.RowAttributes = attributes
-            attributes = rowCtrl.ClonnedAttributes()
+            attributes = rowCtrl.ClonedAttributes()
             If ignoreId Then
                 If AttributeType.HasAttribute(_attributes, "id") Then
                     AttributeType.AddOrUpdateAttribute(attributes, "id", AttributeType.GetAttributeValue(_attributes, "id"))
