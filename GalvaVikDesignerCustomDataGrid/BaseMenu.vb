@@ -23,7 +23,7 @@ Public MustInherit Class BaseMenu
     Protected leftAlignMI As New ToolStripMenuItem("Left")
     Protected centerAlignMI As New ToolStripMenuItem("Center")
     Protected rightAlignMI As New ToolStripMenuItem("Right")
-    Protected justifyAignMI As New ToolStripMenuItem("Justify")
+    Protected justifyAlignMI As New ToolStripMenuItem("Justify")
     Protected topAlignMI As New ToolStripMenuItem("Top")
     Protected middleAlignMI As New ToolStripMenuItem("Middle")
     Protected bottomAlignMI As New ToolStripMenuItem("Bottom")
@@ -67,7 +67,7 @@ Public MustInherit Class BaseMenu
         AddHandler leftAlignMI.Click, AddressOf _grid.alignLeftMI_Click
         AddHandler centerAlignMI.Click, AddressOf _grid.alignCenterMI_Click
         AddHandler rightAlignMI.Click, AddressOf _grid.alignRightMI_Click
-        AddHandler justifyAignMI.Click, AddressOf _grid.alignJustiyMI_Click
+        AddHandler justifyAlignMI.Click, AddressOf _grid.alignJustifyMI_Click
         AddHandler topAlignMI.Click, AddressOf _grid.alignTopMI_Click
         AddHandler middleAlignMI.Click, AddressOf _grid.alignMiddleMI_Click
         AddHandler bottomAlignMI.Click, AddressOf _grid.alignBottomMI_Click
@@ -152,7 +152,7 @@ Public MustInherit Class BaseMenu
 
     Protected Overridable Sub SetAttributeMIGroupItem()
         attributeMIGroup.AddRange(New ToolStripMenuItem() {alignMI, cellAttributesMI, rowAttributesMI})
-        subMenuItem.Add(alignMI, New ToolStripItem() {leftAlignMI, centerAlignMI, rightAlignMI, justifyAignMI, _
+        subMenuItem.Add(alignMI, New ToolStripItem() {leftAlignMI, centerAlignMI, rightAlignMI, justifyAlignMI, _
                                                       New ToolStripSeparator(), topAlignMI, middleAlignMI, bottomAlignMI})
     End Sub
 

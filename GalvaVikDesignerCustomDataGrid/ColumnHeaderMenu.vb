@@ -201,9 +201,9 @@ Public Class ColumnHeaderMenu
         End If
 
         If textAlignment = TextAlignmentType.Justify Then
-            justifyAignMI.Checked = True
+            justifyAlignMI.Checked = True
         Else
-            justifyAignMI.Checked = False
+            justifyAlignMI.Checked = False
         End If
 
         'reset vertical align menu

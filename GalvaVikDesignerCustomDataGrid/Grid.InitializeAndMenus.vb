@@ -730,7 +730,7 @@ Partial Public Class Grid
         Refresh()
     End Sub
 
-    Public Sub alignJustiyMI_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub alignJustifyMI_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         If Designer.CustomDataGrid.Utils.SetTextAlignment(GetCellsInSelectedRegion(), TextAlignmentType.Justify) Then
             RaiseEvent LayoutChanged(New LayoutChangedArgs(GetDataLayout(False, False), CurrentCell, FirstDisplayedCell))
         End If

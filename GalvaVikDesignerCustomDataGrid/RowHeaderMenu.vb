@@ -185,9 +185,9 @@ Public Class RowHeaderMenu
         End If
 
         If textAlignment = TextAlignmentType.Justify Then
-            justifyAignMI.Checked = True
+            justifyAlignMI.Checked = True
         Else
-            justifyAignMI.Checked = False
+            justifyAlignMI.Checked = False
         End If
 
         'reset vertical align menu
