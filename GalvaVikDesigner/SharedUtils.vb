@@ -210,13 +210,13 @@ Public Module SharedUtils
         End If
 
         Dim writer As StreamWriter
-        Dim keepRunning As Boolean = False
+        Dim written As Boolean = False
         writer = Nothing
 
         Dim counter As Integer = 0
         ' A failed write is tried again once per second. The counter only reaches 10 after ten
         ' waits, so there are eleven attempts in total before the last exception is rethrown.
-        Do Until keepRunning
+        Do Until written
 
             Try
 
@@ -235,7 +235,7 @@ Public Module SharedUtils
                 writer.Flush()
                 writer.Close()
 
-                keepRunning = True
+                written = True
 
             Catch ex As System.Exception
 
@@ -488,9 +488,9 @@ Public Module SharedUtils
         ' that folder still exists on disk, so an uninstalled copy with a leftover key reads as
         ' absent.
         If Not IsNothing(key) AndAlso Not IsNothing(key.GetValue("InstallDir")) Then
-            Dim vs2005Dir As String = key.GetValue("InstallDir").ToString()
-            If Directory.Exists(vs2005Dir) Then
-                Return vs2005Dir
+            Dim vs2002Dir As String = key.GetValue("InstallDir").ToString()
+            If Directory.Exists(vs2002Dir) Then
+                Return vs2002Dir
             End If
         End If
         Return Nothing
@@ -499,9 +499,9 @@ Public Module SharedUtils
         Dim regKey As String = "Software\Microsoft\VisualStudio\7.1"
         Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(regKey, False)
         If Not IsNothing(key) AndAlso Not IsNothing(key.GetValue("InstallDir")) Then
-            Dim vs2005Dir As String = key.GetValue("InstallDir").ToString()
-            If Directory.Exists(vs2005Dir) Then
-                Return vs2005Dir
+            Dim vs2003Dir As String = key.GetValue("InstallDir").ToString()
+            If Directory.Exists(vs2003Dir) Then
+                Return vs2003Dir
             End If
         End If
         Return Nothing
@@ -702,18 +702,18 @@ Public Module SharedUtils
         ' no version, it is App_Themes\<Theme option>\BaseStyles.css.
         If IsNothing(appDir) OrElse appDir.Trim() = "" Then Return False
         Dim baseStylesPath As String
-        Dim isTooOld As Boolean = True
-        Dim isTooNew As Boolean = True
+        Dim isOlderThan52 As Boolean = True
+        Dim isOlderThan62 As Boolean = True
 
         Dim v1 As New Version(5, 2, 0)
         Dim v2 As New Version(6, 2, 0)
-        If IsNothing(appVer) OrElse appVer.CompareTo(v1) >= 0 Then isTooOld = False
-        If IsNothing(appVer) OrElse appVer.CompareTo(v2) >= 0 Then isTooNew = False
+        If IsNothing(appVer) OrElse appVer.CompareTo(v1) >= 0 Then isOlderThan52 = False
+        If IsNothing(appVer) OrElse appVer.CompareTo(v2) >= 0 Then isOlderThan62 = False
 
         ' Versions before 5.2 have app styles in the Styles dir
-        If isTooOld Then
+        If isOlderThan52 Then
             baseStylesPath = Path.Combine(appDir, "Styles", "Style.css")
-        ElseIf isTooNew Then
+        ElseIf isOlderThan62 Then
             baseStylesPath = Path.Combine(appDir, "Styles", "BaseStyles.css")
         Else
             ' This uses the app's current "Theme" option. With no option set, the theme part of
