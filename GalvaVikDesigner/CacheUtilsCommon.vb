@@ -39,7 +39,7 @@ Public NotInheritable Class CacheUtilsCommon
         Dim cacheItem As Caching.CacheItem = CM.GetItem(key)
         If bCheckExpirations Then
             'Check to see if the data in the cache for the key has expired
-            If IsHasExpired(cacheItem) Then
+            If HasExpired(cacheItem) Then
                 Return Nothing
             End If
         End If
@@ -54,7 +54,7 @@ Public NotInheritable Class CacheUtilsCommon
         Dim cacheItem As Caching.CacheItem = CM.GetItem(key)
         If bCheckExpirations Then
             'Check to see if the data in the cache for the key has expired
-            If IsHasExpired(cacheItem) Then
+            If HasExpired(cacheItem) Then
                 'Remove the old item from the cache
                 ' remove will raise an exception if not found in the cache
                 Try
@@ -85,7 +85,7 @@ Public NotInheritable Class CacheUtilsCommon
     ''' <summary>
     ''' Nothing counts as not expired; callers test for Nothing separately.
     ''' </summary>
-    Private Shared Function IsHasExpired(ByVal citem As Caching.CacheItem) As Boolean
+    Private Shared Function HasExpired(ByVal citem As Caching.CacheItem) As Boolean
         'cache item can be nothing
         If IsNothing(citem) Then
             Return False
@@ -151,8 +151,8 @@ Public NotInheritable Class CacheUtilsCommon
         ' same file if that directory changes later.
         filepath = Path.GetFullPath(filepath)
         ' The entry expires once the file's last write time differs from when it was added.
-        Dim FileDependency As Caching.Expirations.FileDependency = New Caching.Expirations.FileDependency(filepath)
-        Dim expirations() As Caching.ICacheItemExpiration = New Caching.ICacheItemExpiration() {FileDependency}
+        Dim dependency As Caching.Expirations.FileDependency = New Caching.Expirations.FileDependency(filepath)
+        Dim expirations() As Caching.ICacheItemExpiration = New Caching.ICacheItemExpiration() {dependency}
         CM.Add(key, item, Caching.CacheItemPriority.Normal, Nothing, expirations)
     End Sub
 
