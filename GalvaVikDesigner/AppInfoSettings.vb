@@ -94,16 +94,16 @@ Public Class AppInfoSettings
         'returns the appinfo.xml file information in the form of AppwizardOptions
         Dim s As String = filepath
 
-        Dim oo As AppwizardOptions
+        Dim options As AppwizardOptions
 
         If System.IO.File.Exists(filepath) Then
 
-            oo = AppwizardOptions.GetFromXML(New System.IO.FileInfo(filepath))
+            options = AppwizardOptions.GetFromXML(New System.IO.FileInfo(filepath))
 
         Else
 
             'Default to just getting the master settings information
-            oo = AppwizardOptions.GetFromXML()
+            options = AppwizardOptions.GetFromXML()
             ' An empty PropertyTablePath never equals a path built by GetFilePath. So
             ' GetApplicationSettings rebuilds the settings on every call until the file exists.
             filepath = ""
@@ -114,17 +114,17 @@ Public Class AppInfoSettings
         ' other callers may still hold.
         Reset()
 
-        Dim s2 As AppInfoSettings = Current
-        s2.PropertyTableSet(oo.GetPropertyTable(Nothing))
-        s2.PropertyTablePathSet(filepath)
+        Dim settings As AppInfoSettings = Current
+        settings.PropertyTableSet(options.GetPropertyTable(Nothing))
+        settings.PropertyTablePathSet(filepath)
 
-        s2.GetOptionValue("Version", Nothing)
-        If IsNothing(s2.GetOptionValue("Version", Nothing)) Then
-            s2.SetOptionValue("Version", SharedUtils.GetVersion(), Nothing)
-            s2.SetOptionValue("OriginalVersion", SharedUtils.GetVersion(), Nothing)
+        settings.GetOptionValue("Version", Nothing)
+        If IsNothing(settings.GetOptionValue("Version", Nothing)) Then
+            settings.SetOptionValue("Version", SharedUtils.GetVersion(), Nothing)
+            settings.SetOptionValue("OriginalVersion", SharedUtils.GetVersion(), Nothing)
         End If
-        ' Copies the table back into oo so that a Version added above is part of what is saved.
-        oo.UpdateAppwizardOptions(s2.PropertyTable)
+        ' Copies the table back into options so that a Version added above is part of what is saved.
+        options.UpdateAppwizardOptions(settings.PropertyTable)
 
 
         ' Fix for Bug 21201 
@@ -150,15 +150,14 @@ Public Class AppInfoSettings
                 ' would otherwise be refused.
                 BaseClasses.Utils.FileUtils.SetFileReadOnly(s, False)
             End If
-            AppwizardOptions.SaveToXML(s, oo)
+            AppwizardOptions.SaveToXML(s, options)
         Else
             ' By this point _instance already refers to the new settings, so Current stays
             ' replaced even when the user declines and this exception is thrown.
-            Dim e As New Exception("FailedOpeningReadOnlyAppInfo")
-            Throw e
+            Throw New Exception(Cdf.Constants.Exceptions.FailedOpeningReadOnlyAppInfo)
         End If
 
-        Return s2
+        Return settings
     End Function
 
 
@@ -174,13 +173,13 @@ Public Class AppInfoSettings
 
     Public Shared Function CreateApplicationSettings() As AppInfoSettings
         Dim filepath As String = ""
-        Dim oo As AppwizardOptions = AppwizardOptions.GetFromXML()
+        Dim options As AppwizardOptions = AppwizardOptions.GetFromXML()
 
         Reset()
 
         Dim s As AppInfoSettings = Current
 
-        s.PropertyTableSet(oo.GetPropertyTable(Nothing))
+        s.PropertyTableSet(options.GetPropertyTable(Nothing))
         s.PropertyTablePathSet(filepath)
         Return s
     End Function
@@ -195,8 +194,7 @@ Public Class AppInfoSettings
         If Not IsNothing(result) AndAlso result.PropertyTablePath = filepath Then
             Return result
         Else
-            result = CreateApplicationSettings(filepath)
-            Return result
+            Return CreateApplicationSettings(filepath)
         End If
     End Function
 
@@ -390,9 +388,9 @@ Public Class AppInfoSettings
                             End If
                         End If
                         thisPathX = thisPathX & ps.Name
-                        Dim errorList2 As System.Collections.ArrayList = SetAllOptions(ps.Value, newPathX, thisPathX)
-                        If Not IsNothing(errorList2) Then
-                            errorList.AddRange(errorList2)
+                        Dim nestedErrors As System.Collections.ArrayList = SetAllOptions(ps.Value, newPathX, thisPathX)
+                        If Not IsNothing(nestedErrors) Then
+                            errorList.AddRange(nestedErrors)
                         End If
                     Else
                         If Not AppInfoSettings.Current.SetOptionValue(ps.Name, ps.Value, newPath) Then
@@ -442,15 +440,15 @@ Public Class AppInfoSettings
             pth = ""
         End If
         Dim ReturnList As New System.Collections.ArrayList
-        Dim tmpRL As PropertySpec()
+        Dim nestedOptions As PropertySpec()
         For Each ps As PropertySpec In pt.Properties
             If ps.Name = optionName Then
                 ReturnList.Add(ps)
             Else
                 If Not IsNothing(ps.Value) AndAlso ps.Value.GetType Is GetType(PropertyTable) Then
-                    tmpRL = GetAllOptions(optionName, pth & "/" & ps.Name, ps.Value)
-                    If Not IsNothing(tmpRL) AndAlso tmpRL.Length > 0 Then
-                        ReturnList.AddRange(tmpRL)
+                    nestedOptions = GetAllOptions(optionName, pth & "/" & ps.Name, ps.Value)
+                    If Not IsNothing(nestedOptions) AndAlso nestedOptions.Length > 0 Then
+                        ReturnList.AddRange(nestedOptions)
                     End If
                 End If
             End If
@@ -608,7 +606,7 @@ Public Class AppInfoSettings
                     ' A theme-default MenuStyle gives the fixed "DefaultToTheme". Other options
                     ' look up the top-level Theme option.
                     If optionName = "MenuStyle" Then
-                        Return "DefaultToTheme".ToString
+                        Return Cdf.Constants.Menu.ThemeDefaultValue
                     End If
                     Dim s As PropertySpec = GetOption("Theme", "")
                     If Not IsNothing(s) AndAlso Not IsNothing(s.Value) Then
@@ -804,7 +802,6 @@ Public Class AppInfoSettings
 
     Friend Shared Function GetRealFromDisplayValue(ByVal valu As String, ByVal vDes As ValueDescriptor) As String
         Dim v As ValueList
-        Dim newValu As String
 
         If IsNothing(vDes) Then
             Return valu
@@ -816,9 +813,7 @@ Public Class AppInfoSettings
             v = vDes.Item
             For Each oi As OptnListItem In v.optionitem
                 If valu = oi.displayname Then
-                    newValu = oi.value
-
-                    Return newValu
+                    Return oi.value
                 End If
             Next
         End If
@@ -830,7 +825,6 @@ Public Class AppInfoSettings
 
     Friend Shared Function GetDisplayFromRealValue(ByVal valu As String, ByVal vDes As ValueDescriptor) As String
         Dim v As ValueList
-        Dim newValu As String
 
         If IsNothing(vDes) Then
             Return valu
@@ -840,8 +834,7 @@ Public Class AppInfoSettings
             v = vDes.Item
             For Each oi As OptnListItem In v.optionitem
                 If valu = oi.value Then
-                    newValu = oi.displayname
-                    Return newValu
+                    Return oi.displayname
                 End If
             Next
         End If
