@@ -660,8 +660,7 @@ Public Class DesignerSettings
         Dim item As AppSettingsItem = _appSettingsEditor.Item(key)
         If Not IsNothing(item) Then
             Try
-                Dim v As Boolean = Boolean.Parse(item.Value)
-                Return v
+                Return Boolean.Parse(item.Value)
             Catch
             End Try
         End If
@@ -1013,7 +1012,7 @@ Public Class DesignerSettings
     End Property
 
     Private _DefaultDirectory As String
-    Public Property Defaultdirectory() As String
+    Public Property DefaultDirectory() As String
         Get
             ' The default is applied on first read and kept in memory only. The file gets the key
             ' only once the setter runs. The other string getters with Nothing checks behave the
@@ -1482,7 +1481,7 @@ Public Class DesignerSettings
             If IsNothing(_Theme) Then
                 Dim themeProps As ThemeProperties
                 For Each themeProps In SharedUtils.GetAvailableThemes("")
-                    If StringUtils.InvariantUCase(themeProps.ThemeName) = StringUtils.InvariantUCase("Kilimanjaro") Then
+                    If StringUtils.InvariantUCase(themeProps.ThemeName) = StringUtils.InvariantUCase(SharedUtils.DefaultTheme) Then
                         _Theme = themeProps.ThemeName
                         Exit For
                     Else
@@ -1826,7 +1825,7 @@ Public Class DesignerSettings
     Public Property PopupThreshold() As String
         Get
             If IsNothing(_PopupThreshold) Then
-                _PopupThreshold = "100"
+                _PopupThreshold = Cdf.Constants.FieldValueAttributes.PopupThresholdDefaultValue
             End If
             Return _PopupThreshold
         End Get
@@ -1839,7 +1838,7 @@ Public Class DesignerSettings
     Public Property FieldMaxLength() As String
         Get
             If IsNothing(_FieldMaxLength) Then
-                _FieldMaxLength = "100"
+                _FieldMaxLength = Cdf.Constants.FieldValueAttributes.FieldMaxLengthDefaultValue
             End If
             Return _FieldMaxLength
         End Get
@@ -1852,7 +1851,7 @@ Public Class DesignerSettings
     Public Property ImagePercentSize() As String
         Get
             If IsNothing(_ImagePercentSize) Then
-                _ImagePercentSize = "20"
+                _ImagePercentSize = Cdf.Constants.FieldValueAttributes.ImagePercentSizeValue
             End If
             Return _ImagePercentSize
         End Get
@@ -1865,7 +1864,7 @@ Public Class DesignerSettings
     Public Property MaxGenItem() As String
         Get
             If IsNothing(_MaxGenItem) Then
-                _MaxGenItem = "100"
+                _MaxGenItem = Cdf.Constants.FieldValueAttributes.MaxGenItemDefaultValue
             End If
             Return _MaxGenItem
         End Get
@@ -1878,7 +1877,7 @@ Public Class DesignerSettings
     Public Property ShowTableSize() As String
         Get
             If IsNothing(_ShowTableSize) Then
-                _ShowTableSize = "10"
+                _ShowTableSize = Cdf.Constants.FieldValueAttributes.TableSizeDefaultValue
             End If
             Return _ShowTableSize
         End Get
@@ -1891,7 +1890,7 @@ Public Class DesignerSettings
     Public Property EditTableSize() As String
         Get
             If IsNothing(_EditTableSize) Then
-                _EditTableSize = "10"
+                _EditTableSize = Cdf.Constants.FieldValueAttributes.TableSizeDefaultValue
             End If
             Return _EditTableSize
         End Get
@@ -2064,7 +2063,7 @@ Public Class DesignerSettings
     Public Property MenuItems() As String
         Get
             If IsNothing(_MenuItems) Then
-                _MenuItems = "50"
+                _MenuItems = Cdf.Constants.FieldValueAttributes.MenuItemsDefaultValue
             End If
             Return _MenuItems
         End Get
@@ -2170,7 +2169,7 @@ Public Class DesignerSettings
     Public Property MinListItems() As String
         Get
             If IsNothing(_MinListItems) Then
-                _MinListItems = "100"
+                _MinListItems = Cdf.Constants.FieldValueAttributes.MinListItemsDefaultValue
             End If
             Return _MinListItems
         End Get
@@ -2392,7 +2391,7 @@ Public Class DesignerSettings
     Public Property AutoTypeAheadMinChars() As String
         Get
             If IsNothing(_AutoTypeAheadMinChars) Then
-                _AutoTypeAheadMinChars = "2"
+                _AutoTypeAheadMinChars = Cdf.Constants.SearchFilterAttributes.AutoTypeAheadMinCharsDefaultValue
             End If
             Return _AutoTypeAheadMinChars
         End Get
@@ -2406,7 +2405,7 @@ Public Class DesignerSettings
     Public Property AutoTypeAheadDelay() As String
         Get
             If IsNothing(_AutoTypeAheadDelay) Then
-                _AutoTypeAheadDelay = "700"
+                _AutoTypeAheadDelay = Cdf.Constants.SearchFilterAttributes.AutoTypeAheadDelayDefaultValue
             End If
             Return _AutoTypeAheadDelay
         End Get
@@ -2420,7 +2419,7 @@ Public Class DesignerSettings
     Public Property AutoTypeAheadListSize() As String
         Get
             If IsNothing(_AutoTypeAheadListSize) Then
-                _AutoTypeAheadListSize = "10"
+                _AutoTypeAheadListSize = Cdf.Constants.SearchFilterAttributes.AutoTypeAheadListSizeDefaultValue
             End If
             Return _AutoTypeAheadListSize
         End Get
@@ -2434,7 +2433,7 @@ Public Class DesignerSettings
     Public Property RTEHTMLThreshold() As String
         Get
             If IsNothing(_RTEHTMLThreshold) Then
-                _RTEHTMLThreshold = "500"
+                _RTEHTMLThreshold = Cdf.Constants.RichTextEditor.RTEHTMLThresholdValue
             End If
             Return _RTEHTMLThreshold
         End Get
@@ -2449,7 +2448,7 @@ Public Class DesignerSettings
     Public Property RTEThreshold() As String
         Get
             If IsNothing(_RTEThreshold) Then
-                _RTEThreshold = "500"
+                _RTEThreshold = Cdf.Constants.RichTextEditor.RTEThresholdValue
             End If
             Return _RTEThreshold
         End Get
@@ -2505,7 +2504,7 @@ Public Class DesignerSettings
     Public Property RTERecordWidth() As String
         Get
             If IsNothing(_RTERecordWidth) Then
-                _RTERecordWidth = "640"
+                _RTERecordWidth = Cdf.Constants.RichTextEditor.RTERecordWidthDefaultValue
             End If
             Return _RTERecordWidth
         End Get
@@ -2519,7 +2518,7 @@ Public Class DesignerSettings
     Public Property RTERecordHeight() As String
         Get
             If IsNothing(_RTERecordHeight) Then
-                _RTERecordHeight = "350"
+                _RTERecordHeight = Cdf.Constants.RichTextEditor.RTERecordHeightDefaultValue
             End If
             Return _RTERecordHeight
         End Get
@@ -2534,7 +2533,7 @@ Public Class DesignerSettings
     Public Property RTETableWidth() As String
         Get
             If IsNothing(_RTETableWidth) Then
-                _RTETableWidth = "355"
+                _RTETableWidth = Cdf.Constants.RichTextEditor.RTETableWidthDefaultValue
             End If
             Return _RTETableWidth
         End Get
@@ -2548,7 +2547,7 @@ Public Class DesignerSettings
     Public Property RTETableHeight() As String
         Get
             If IsNothing(_RTETableHeight) Then
-                _RTETableHeight = "200"
+                _RTETableHeight = Cdf.Constants.RichTextEditor.RTETableHeightDefaultValue
             End If
             Return _RTETableHeight
         End Get
