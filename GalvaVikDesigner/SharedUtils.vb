@@ -39,7 +39,7 @@ Public Module SharedUtils
     Public Const APPLICATION_STORED_PROCEDURES As String = "StoredProcedures"
     Public Const APPLICATION_WEB_REFERENCES As String = "Web References"
     Public Const APPLICATION_FRONT_PAGE_EXTENSIONS As String = "_vti_cnf"
-    Public Const APPLICATION_TEST_CONFUGURATION As String = "TestConfiguration"
+    Public Const APPLICATION_TEST_CONFIGURATION As String = "TestConfiguration"
     Public Const APPLICATION_TROUBLESHOOTING As String = "Troubleshooting"
     Public Const APPLICATION_GLOBALRESOURCES As String = "App_GlobalResources"
     Public Const APPLICATION_APP_CODE As String = "App_Code"
@@ -58,14 +58,14 @@ Public Module SharedUtils
     Public Const DESIGNER_IMAGES As String = "Images"
     Public Const DESIGNER_HEADER_FOOTER As String = "Header and Footer"
     Public Const DESIGNER_SHARED As String = "Shared"
-    Public Const DESINGER_PAGES As String = "Pages"
+    Public Const DESIGNER_PAGES As String = "Pages"
     Public Const DESIGNER_MENUS As String = "Menu Panels"
     Public Const DESIGNER_SECURITY As String = "Security"
     Public Const DESIGNER_LANGUAGE As String = "Language"
 
     Public Const DESIGN_THEMES As String = "Design Themes"
     Public Const DESIGN_THEMES_COMMON As String = "Common"
-    Public Const DESIGN_THEMES_THUMNAILS As String = "Thumbnails"
+    Public Const DESIGN_THEMES_THUMBNAILS As String = "Thumbnails"
 
     Public Const CODE_CUSTOMIZATIONS As String = "Code Customizations"
     Public Const TOOLBOX_CONTROLS As String = "Toolbox Controls"
@@ -120,10 +120,10 @@ Public Module SharedUtils
     Public Const ShowRecordDetailonSide As String = "Show Record - detail table on side"
     Public Const WebReport As String = "Web Report"
     Public Const TableInTable As String = "Table in Table - detail in same row"
-    Public Const TableInTableOnSeperateRow As String = "Table in Table - detail in separate row"
+    Public Const TableInTableOnSeparateRow As String = "Table in Table - detail in separate row"
     Public Const RecordInsideTableRecordOnSameRow As String = "Record in Table - record in same row"
     Public Const RecordInsideTableRecordInColumn As String = "Record in Table - record in separate column"
-    Public Const RecordInsideTableRecordOnSeperateRow As String = "Record in Table - record in separate row"
+    Public Const RecordInsideTableRecordOnSeparateRow As String = "Record in Table - record in separate row"
     Public Const ShowSelectRecord As String = "Select and Show Record - detail table below"
     Public Const EditSelectRecord As String = "Select and Edit Record - editable detail table below"
     Public Const ShowSearchRecord As String = "Search and Show Record - detail table below"
@@ -673,7 +673,7 @@ Public Module SharedUtils
     End Function
 
     Public Function GetThemeThumbnailPath(ByVal themeName As String) As String
-        Dim newp As String = GetDesignThemesPath(themeName, Path.Combine(SharedUtils.DESIGN_THEMES_THUMNAILS, "PageStyle.gif"))
+        Dim newp As String = GetDesignThemesPath(themeName, Path.Combine(SharedUtils.DESIGN_THEMES_THUMBNAILS, "PageStyle.gif"))
         ' A theme without a thumbnail gets the shared no-image picture, so callers always receive
         ' a path.
         If Not System.IO.File.Exists(newp) Then

@@ -49,7 +49,7 @@ Public Class Constants
         Public Const RTELanguageDefaultValue As String = "en"
 
         Public Const RTELanguageDirection As String = "LanguageDirection"
-        Public Const RETLanguageDirectionDefaultValue As String = "ltr"
+        Public Const RTELanguageDirectionDefaultValue As String = "ltr"
 
         Public Const RTEHTMLEncode As String = "HTMLEncodeValue"
         Public Const RTEHTMLEncodeDefault As String = "RTEHTMLEncodeDefault"
@@ -86,7 +86,7 @@ Public Class Constants
         ''' The value has no string twin. It lies between the table default width (355) and the
         ''' record default width (640), so the two defaults fall on opposite sides of it.
         ''' </summary>
-        Public Const RTEToolbarswitchThreshholdInteger As Integer = 600
+        Public Const RTEToolbarSwitchThresholdInteger As Integer = 600
 
         Public Const RTEShowToolbar As String = "RichTextEditorShowToolbar"
         Public Const RTEShowRecordToolbar As String = "RTEShowRecordToolbar"
@@ -522,7 +522,7 @@ Public Class Constants
         Public Const EditRecordDetailTablesNum As String = "EditRecordDetailTablesNum"
         Public Const ShowRecordDetailTablesNum As String = "ShowRecordDetailTablesNum"
         ''' <summary>
-        ''' All three defaults equal PropertyGridValues.Two, the first DetailTableNumValeList entry.
+        ''' All three defaults equal PropertyGridValues.Two, the first DetailTableNumValueList entry.
         ''' </summary>
         Public Const AddRecordDetailTablesNumDefaultValue As String = "Two"
         Public Const EditRecordDetailTablesNumDefaultValue As String = "Two"
@@ -611,7 +611,7 @@ Public Class Constants
         ''' PropertyGridValues.DefaultToTheme, so the two cannot be compared directly.
         ''' </summary>
         Public Const ThemeDefaultValue As String = "DefaultToTheme"
-        Public Const HorizonatalMenu As String = "Horizontal"
+        Public Const HorizontalMenu As String = "Horizontal"
         Public Const VerticalMenu As String = "Vertical"
     End Class
 
@@ -803,7 +803,7 @@ Public Class Constants
         ''' Order here is Two, None, All. The first entry, "Two", is the same text as the
         ''' detail-table defaults in FieldValueAttributes.
         ''' </summary>
-        Public Shared DetailTableNumValeList As String() = {PropertyGridValues.Two, _
+        Public Shared DetailTableNumValueList As String() = {PropertyGridValues.Two, _
                                             PropertyGridValues.None, _
                                             PropertyGridValues.All}
 
