@@ -92,7 +92,7 @@ Public Class AppInfoSettings
     Public Shared Function CreateApplicationSettings(ByVal filepath As String) As AppInfoSettings
 
         'returns the appinfo.xml file information in the form of AppwizardOptions
-        Dim s As String = filepath
+        Dim originalPath As String = filepath
 
         Dim options As AppwizardOptions
 
@@ -130,10 +130,10 @@ Public Class AppInfoSettings
         ' Fix for Bug 21201 
         ' Overwrite the current file regardless if it is read only
         Dim res As DialogResult = DialogResult.Yes
-        ' The prompt and the save use s, the path as passed in. filepath may have been cleared to
-        ' "" above when no file existed, but s still holds the original path.
-        If System.IO.File.Exists(s) AndAlso ((System.IO.File.GetAttributes(s) And System.IO.FileAttributes.ReadOnly) > 0) Then
-            Dim message As String = s & "  cannot be updated because the file is write-protected." & vbCrLf & vbCrLf
+        ' The prompt and the save use originalPath, the path as passed in. filepath may have been
+        ' cleared to "" above when no file existed.
+        If System.IO.File.Exists(originalPath) AndAlso ((System.IO.File.GetAttributes(originalPath) And System.IO.FileAttributes.ReadOnly) > 0) Then
+            Dim message As String = originalPath & "  cannot be updated because the file is write-protected." & vbCrLf & vbCrLf
             message = message & "• If this file is managed by a source code control system, check out this file before opening your application in GalvaVik Designer." & vbCrLf & vbCrLf
             message = message & "• If this file is in use by another program, close the other program before opening " & _
                      "your application in GalvaVik Designer." & vbCrLf & vbCrLf
@@ -145,12 +145,12 @@ Public Class AppInfoSettings
         ' read-only file can turn the answer to No.
         If res = DialogResult.Yes Then
             'we're going to over write the file even if it's readonly!
-            If System.IO.File.Exists(s) AndAlso ((System.IO.File.GetAttributes(s) And System.IO.FileAttributes.ReadOnly) > 0) Then
+            If System.IO.File.Exists(originalPath) AndAlso ((System.IO.File.GetAttributes(originalPath) And System.IO.FileAttributes.ReadOnly) > 0) Then
                 ' The read-only attribute is cleared first because writing to a read-only file
                 ' would otherwise be refused.
-                BaseClasses.Utils.FileUtils.SetFileReadOnly(s, False)
+                BaseClasses.Utils.FileUtils.SetFileReadOnly(originalPath, False)
             End If
-            AppwizardOptions.SaveToXML(s, options)
+            AppwizardOptions.SaveToXML(originalPath, options)
         Else
             ' By this point _instance already refers to the new settings, so Current stays
             ' replaced even when the user declines and this exception is thrown.
