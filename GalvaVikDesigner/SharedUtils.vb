@@ -224,8 +224,8 @@ Public Module SharedUtils
                     FileUtils.SetFileReadOnly(filename, False)
                 Else
                     ' check if the file is read only....
-                    Dim ff As FileAttributes = If(File.Exists(filename), File.GetAttributes(filename), FileAttributes.Normal)
-                    If CBool(ff And FileAttributes.ReadOnly) Then
+                    Dim attributes As FileAttributes = If(File.Exists(filename), File.GetAttributes(filename), FileAttributes.Normal)
+                    If CBool(attributes And FileAttributes.ReadOnly) Then
                         Return
                     End If
                 End If
@@ -596,12 +596,12 @@ Public Module SharedUtils
             If Not IsNothing(themeName) AndAlso themeName.Trim() <> "" Then
                 Dim enabled As Boolean = IsThemeEnabled(themeName.ToUpperInvariant)
                 Dim edition As String = GetEditionForTheme(themeName.ToUpperInvariant)
-                Dim f As New ThemeProperties(False, themeName, enabled, edition)
+                Dim themeProps As New ThemeProperties(False, themeName, enabled, edition)
                 ' Check This one
                 If StringUtils.InvariantUCase(themeName).Equals(StringUtils.InvariantUCase(checkedOne)) Then
-                    f.Checked = True
+                    themeProps.Checked = True
                 End If
-                arr.Add(f)
+                arr.Add(themeProps)
             End If
         Next
         Return CType(arr.ToArray(GetType(ThemeProperties)), ThemeProperties())
@@ -673,13 +673,13 @@ Public Module SharedUtils
     End Function
 
     Public Function GetThemeThumbnailPath(ByVal themeName As String) As String
-        Dim newp As String = GetDesignThemesPath(themeName, Path.Combine(SharedUtils.DESIGN_THEMES_THUMBNAILS, "PageStyle.gif"))
+        Dim thumbnailPath As String = GetDesignThemesPath(themeName, Path.Combine(SharedUtils.DESIGN_THEMES_THUMBNAILS, "PageStyle.gif"))
         ' A theme without a thumbnail gets the shared no-image picture, so callers always receive
         ' a path.
-        If Not System.IO.File.Exists(newp) Then
-            newp = GetNoImageThumbnailPath()
+        If Not System.IO.File.Exists(thumbnailPath) Then
+            thumbnailPath = GetNoImageThumbnailPath()
         End If
-        Return newp
+        Return thumbnailPath
     End Function
     Public Function GetNoImageThumbnailPath() As String
         Return GetDesignThemesPath("", NoImageFile)
