@@ -39,7 +39,7 @@ Public Module SharedUtils
     Public Const APPLICATION_STORED_PROCEDURES As String = "StoredProcedures"
     Public Const APPLICATION_WEB_REFERENCES As String = "Web References"
     Public Const APPLICATION_FRONT_PAGE_EXTENSIONS As String = "_vti_cnf"
-    Public Const APPLICATION_TEST_CONFUGURATION As String = "TestConfiguration"
+    Public Const APPLICATION_TEST_CONFIGURATION As String = "TestConfiguration"
     Public Const APPLICATION_TROUBLESHOOTING As String = "Troubleshooting"
     Public Const APPLICATION_GLOBALRESOURCES As String = "App_GlobalResources"
     Public Const APPLICATION_APP_CODE As String = "App_Code"
@@ -58,14 +58,14 @@ Public Module SharedUtils
     Public Const DESIGNER_IMAGES As String = "Images"
     Public Const DESIGNER_HEADER_FOOTER As String = "Header and Footer"
     Public Const DESIGNER_SHARED As String = "Shared"
-    Public Const DESINGER_PAGES As String = "Pages"
+    Public Const DESIGNER_PAGES As String = "Pages"
     Public Const DESIGNER_MENUS As String = "Menu Panels"
     Public Const DESIGNER_SECURITY As String = "Security"
     Public Const DESIGNER_LANGUAGE As String = "Language"
 
     Public Const DESIGN_THEMES As String = "Design Themes"
     Public Const DESIGN_THEMES_COMMON As String = "Common"
-    Public Const DESIGN_THEMES_THUMNAILS As String = "Thumbnails"
+    Public Const DESIGN_THEMES_THUMBNAILS As String = "Thumbnails"
 
     Public Const CODE_CUSTOMIZATIONS As String = "Code Customizations"
     Public Const TOOLBOX_CONTROLS As String = "Toolbox Controls"
@@ -120,10 +120,10 @@ Public Module SharedUtils
     Public Const ShowRecordDetailonSide As String = "Show Record - detail table on side"
     Public Const WebReport As String = "Web Report"
     Public Const TableInTable As String = "Table in Table - detail in same row"
-    Public Const TableInTableOnSeperateRow As String = "Table in Table - detail in separate row"
+    Public Const TableInTableOnSeparateRow As String = "Table in Table - detail in separate row"
     Public Const RecordInsideTableRecordOnSameRow As String = "Record in Table - record in same row"
     Public Const RecordInsideTableRecordInColumn As String = "Record in Table - record in separate column"
-    Public Const RecordInsideTableRecordOnSeperateRow As String = "Record in Table - record in separate row"
+    Public Const RecordInsideTableRecordOnSeparateRow As String = "Record in Table - record in separate row"
     Public Const ShowSelectRecord As String = "Select and Show Record - detail table below"
     Public Const EditSelectRecord As String = "Select and Edit Record - editable detail table below"
     Public Const ShowSearchRecord As String = "Search and Show Record - detail table below"
@@ -210,13 +210,13 @@ Public Module SharedUtils
         End If
 
         Dim writer As StreamWriter
-        Dim keepRunning As Boolean = False
+        Dim written As Boolean = False
         writer = Nothing
 
         Dim counter As Integer = 0
         ' A failed write is tried again once per second. The counter only reaches 10 after ten
         ' waits, so there are eleven attempts in total before the last exception is rethrown.
-        Do Until keepRunning
+        Do Until written
 
             Try
 
@@ -224,8 +224,8 @@ Public Module SharedUtils
                     FileUtils.SetFileReadOnly(filename, False)
                 Else
                     ' check if the file is read only....
-                    Dim ff As FileAttributes = If(File.Exists(filename), File.GetAttributes(filename), FileAttributes.Normal)
-                    If CBool(ff And FileAttributes.ReadOnly) Then
+                    Dim attributes As FileAttributes = If(File.Exists(filename), File.GetAttributes(filename), FileAttributes.Normal)
+                    If CBool(attributes And FileAttributes.ReadOnly) Then
                         Return
                     End If
                 End If
@@ -235,7 +235,7 @@ Public Module SharedUtils
                 writer.Flush()
                 writer.Close()
 
-                keepRunning = True
+                written = True
 
             Catch ex As System.Exception
 
@@ -488,9 +488,9 @@ Public Module SharedUtils
         ' that folder still exists on disk, so an uninstalled copy with a leftover key reads as
         ' absent.
         If Not IsNothing(key) AndAlso Not IsNothing(key.GetValue("InstallDir")) Then
-            Dim vs2005Dir As String = key.GetValue("InstallDir").ToString()
-            If Directory.Exists(vs2005Dir) Then
-                Return vs2005Dir
+            Dim vs2002Dir As String = key.GetValue("InstallDir").ToString()
+            If Directory.Exists(vs2002Dir) Then
+                Return vs2002Dir
             End If
         End If
         Return Nothing
@@ -499,9 +499,9 @@ Public Module SharedUtils
         Dim regKey As String = "Software\Microsoft\VisualStudio\7.1"
         Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(regKey, False)
         If Not IsNothing(key) AndAlso Not IsNothing(key.GetValue("InstallDir")) Then
-            Dim vs2005Dir As String = key.GetValue("InstallDir").ToString()
-            If Directory.Exists(vs2005Dir) Then
-                Return vs2005Dir
+            Dim vs2003Dir As String = key.GetValue("InstallDir").ToString()
+            If Directory.Exists(vs2003Dir) Then
+                Return vs2003Dir
             End If
         End If
         Return Nothing
@@ -596,12 +596,12 @@ Public Module SharedUtils
             If Not IsNothing(themeName) AndAlso themeName.Trim() <> "" Then
                 Dim enabled As Boolean = IsThemeEnabled(themeName.ToUpperInvariant)
                 Dim edition As String = GetEditionForTheme(themeName.ToUpperInvariant)
-                Dim f As New ThemeProperties(False, themeName, enabled, edition)
+                Dim themeProps As New ThemeProperties(False, themeName, enabled, edition)
                 ' Check This one
                 If StringUtils.InvariantUCase(themeName).Equals(StringUtils.InvariantUCase(checkedOne)) Then
-                    f.Checked = True
+                    themeProps.Checked = True
                 End If
-                arr.Add(f)
+                arr.Add(themeProps)
             End If
         Next
         Return CType(arr.ToArray(GetType(ThemeProperties)), ThemeProperties())
@@ -673,13 +673,13 @@ Public Module SharedUtils
     End Function
 
     Public Function GetThemeThumbnailPath(ByVal themeName As String) As String
-        Dim newp As String = GetDesignThemesPath(themeName, Path.Combine(SharedUtils.DESIGN_THEMES_THUMNAILS, "PageStyle.gif"))
+        Dim thumbnailPath As String = GetDesignThemesPath(themeName, Path.Combine(SharedUtils.DESIGN_THEMES_THUMBNAILS, "PageStyle.gif"))
         ' A theme without a thumbnail gets the shared no-image picture, so callers always receive
         ' a path.
-        If Not System.IO.File.Exists(newp) Then
-            newp = GetNoImageThumbnailPath()
+        If Not System.IO.File.Exists(thumbnailPath) Then
+            thumbnailPath = GetNoImageThumbnailPath()
         End If
-        Return newp
+        Return thumbnailPath
     End Function
     Public Function GetNoImageThumbnailPath() As String
         Return GetDesignThemesPath("", NoImageFile)
@@ -702,18 +702,18 @@ Public Module SharedUtils
         ' no version, it is App_Themes\<Theme option>\BaseStyles.css.
         If IsNothing(appDir) OrElse appDir.Trim() = "" Then Return False
         Dim baseStylesPath As String
-        Dim isTooOld As Boolean = True
-        Dim isTooNew As Boolean = True
+        Dim isOlderThan52 As Boolean = True
+        Dim isOlderThan62 As Boolean = True
 
         Dim v1 As New Version(5, 2, 0)
         Dim v2 As New Version(6, 2, 0)
-        If IsNothing(appVer) OrElse appVer.CompareTo(v1) >= 0 Then isTooOld = False
-        If IsNothing(appVer) OrElse appVer.CompareTo(v2) >= 0 Then isTooNew = False
+        If IsNothing(appVer) OrElse appVer.CompareTo(v1) >= 0 Then isOlderThan52 = False
+        If IsNothing(appVer) OrElse appVer.CompareTo(v2) >= 0 Then isOlderThan62 = False
 
         ' Versions before 5.2 have app styles in the Styles dir
-        If isTooOld Then
+        If isOlderThan52 Then
             baseStylesPath = Path.Combine(appDir, "Styles", "Style.css")
-        ElseIf isTooNew Then
+        ElseIf isOlderThan62 Then
             baseStylesPath = Path.Combine(appDir, "Styles", "BaseStyles.css")
         Else
             ' This uses the app's current "Theme" option. With no option set, the theme part of
