@@ -390,9 +390,9 @@ Partial Public Class Grid
                 defPrimary = GetCell(prev.RowIndex, colIndex + 1)
                 ' check for invalid selection, if the start end splits
                 ' a spanbrach of cells
-                For br = 0 To prev.CellSpan - 1
-                    For bc = 0 To prev.RowSpan - 1
-                        checkCell = GetCell(prev.RowIndex + bc, br + prev.ColumnIndex)
+                For bc = 0 To prev.CellSpan - 1
+                    For br = 0 To prev.RowSpan - 1
+                        checkCell = GetCell(prev.RowIndex + br, bc + prev.ColumnIndex)
                         If checkCell.ColumnIndex > colIndex Then
                             checkCell.SpannedBy = defPrimary
                             hasChanged = True
